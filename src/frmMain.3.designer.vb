@@ -1,0 +1,54 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ToolStripSmoothButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents OpenFuelMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OpenIgnitionMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OpenDesiredLambdaMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FuelButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents IgnitionButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents SaveButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ExportMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExportFuelMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExportIgnitionMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExportDesiredLambdaMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ImportMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ImportFuelMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ImportIgnitionMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ImportDesiredLambdaMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator20 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ResetEepromMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuRealTimePlot As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents StatusBarLabel6 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents Menu3dLambdaDesired As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Menu3dLambdaCorrection As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator22 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MenuTuning As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuFuel As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuIgnition As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuDesiredLambda As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuLambdaArray As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator10 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MenuAWBcomp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuAccelComp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuCylinderComp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuIac As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuLambdaControl As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator13 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents menuUserCut As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuDigitalInputs As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuDigitalOutputs As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator14 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MenuSaveEcuData As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuPassword As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuData As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator24 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MenuDiagnostics As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuOutputDiagnostics As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuInputDiagnostics As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuTriggerDiagnostics As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuStatus As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator25 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MenuSetupSensors As System.Windows.Forms.ToolStripMenuItem
+End Class

@@ -1,0 +1,53 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents menuUserData As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDataAcqusition As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDataAcq As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MenuSystemColors As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuPeakAndHold As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuBasic As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator12 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MenuPwm As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuPwm1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuPwm2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuPwm3 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuPwm4 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuPwm5 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuPwm6 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuPwm7 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuPwm8 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator16 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents menuResetWindowPositions As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuCloseAllWindows As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator26 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator21 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ecuNotesLabel As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ToolStripSeparator27 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents menuEcuNotes As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStrip3 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripButton1 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents menuSetupUserSensors As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDataAcqChannel As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuAFcomp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuCFcomp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuAIcomp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuCIcomp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuExtra As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuFuelAngle As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuWireDiagram As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuTest As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripAddSubText As quateTra.MyToolStripTextBox
+    Friend WithEvents ToolStripMultDivideText As quateTra.MyToolStripTextBox
+    Friend WithEvents menuTractionControl As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuSecondaryTables As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuCopyToClipboard As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuFindEcuQuick As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuSystemInfo As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuOnOff As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuPwmTable As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menu2DGraph As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menu3dGraph As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuEthernetSetup As System.Windows.Forms.ToolStripMenuItem
+End Class

@@ -1,0 +1,53 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents myImageList As System.Windows.Forms.ImageList
+    Friend WithEvents ToolStripLabel1 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents menuUser As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuUser0 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuUser1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuUser2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuUser3 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuUser4 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuUser5 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuUser6 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuUser7 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuSetupLight As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuCylinderCompFuel As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDigitalNames As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuCloseCurrentWindow As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDebug As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuStatus1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDataExpander As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDataExpanderSetup As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDisplay0 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDisplay1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDisplay2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuTuningSlider As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator23 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents menuStartingComp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuPrintClipBoard As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PrintDocument1 As System.Drawing.Printing.PrintDocument
+    Friend WithEvents PrintDialog1 As System.Windows.Forms.PrintDialog
+    Friend WithEvents menuHelpChm As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuCanBus As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuLaunchControl As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripAfrText As quateTra.MyToolStripTextBox
+    Friend WithEvents menuUav As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuResetStartup As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator28 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripAfrLabel As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents toolStripGradientButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents TuningSliderButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents menuSpeedLimit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuChargeTime As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuMapCompFuelNew As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuBaroCompFuel As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuTpsQuickCal As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuKnock As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuReBoot As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuAntiLagControl As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuFuelCompensation As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuIgnitionComp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuUserDigitalInputs As System.Windows.Forms.ToolStripMenuItem
+End Class
