@@ -6,8 +6,8 @@ Public Enum MyGridSortModes    ' My Original header sort before I discovered the
     DescendingNumericCompare = -3
 End Enum
 Public Class MyBaseClass
-    Public column As Array
-    Public cell As Array
+    Public column() As Object
+    Public cell(,) As Object
 
 
     Public Sub New()

@@ -604,3 +604,64 @@ Public Class MyToolStripButton
 
     End Sub
 End Class
+
+''' <summary>
+''' A numeric text box. myValue holds the last accepted number; on leaving the box the text is
+''' read, held to myMinValue..myMaxValue and shown again in myFormat, before LostFocus handlers run.
+''' </summary>
+Public Class MyTextBox
+    Inherits TextBox
+    Public Property myValue As Single
+    Public Property myMinValue As Single = Single.MinValue
+    Public Property myMaxValue As Single = Single.MaxValue
+    Public Property myFormat As String = ""
+
+    ''' <summary>
+    ''' The text as a number held to the limits; text that is not a number gives myValue.
+    ''' </summary>
+    Public ReadOnly Property SingleValue As Single
+        Get
+            Dim value As Single
+            If Not Single.TryParse(Me.Text, value) Then value = myValue
+            If value < myMinValue Then value = myMinValue
+            If value > myMaxValue Then value = myMaxValue
+            Return value
+        End Get
+    End Property
+
+    Protected Overrides Sub OnLostFocus(e As System.EventArgs)
+        myValue = SingleValue
+        Me.Text = myValue.ToString(myFormat)
+        MyBase.OnLostFocus(e)
+    End Sub
+End Class
+
+''' <summary>
+''' A text box for names.
+''' </summary>
+Public Class MyStringBox
+    Inherits TextBox
+End Class
+
+Public Class MyToolStripTextBox
+    Inherits ToolStripTextBox
+End Class
+
+''' <summary>
+''' A plain grid that shows fixed rows and columns: no new row, no resizing, headers as set.
+''' </summary>
+Public Class simpleGrid
+    Inherits DataGridView
+
+    Public Sub New()
+        Me.AllowUserToAddRows = False
+        Me.AllowUserToDeleteRows = False
+        Me.AllowUserToResizeColumns = False
+        Me.AllowUserToResizeRows = False
+        Me.ColumnHeadersHeightSizeMode = Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.DisableResizing
+        Me.RowHeadersWidthSizeMode = Windows.Forms.DataGridViewRowHeadersWidthSizeMode.DisableResizing
+        Me.EnableHeadersVisualStyles = False
+        Me.ShowCellToolTips = False
+        Me.MultiSelect = True
+    End Sub
+End Class

@@ -12,17 +12,6 @@ Imports System.Net.Sockets
 Module frmEthernet
 
 
-    ''' <summary>
-    ''' Used whenever ecuOnline is True, so both clients must already be created by then.
-    ''' </summary>
-    Public sendingUdpClient As System.Net.Sockets.UdpClient
-    Public receivingUdpClient As System.Net.Sockets.UdpClient
-    ''' <summary>
-    ''' Passed ByRef to Receive, which replaces it with the address of whoever sent the last
-    ''' datagram.
-    ''' </summary>
-    Public myIpEndPoint As System.Net.IPEndPoint
-
 
 #Region "ethernetDataExpander"
     ''' <summary>

@@ -4,14 +4,6 @@
 ''' follow it with zero bytes.
 ''' </summary>
 Module frmEthernet
-    Public sendingUdpClient As System.Net.Sockets.UdpClient
-    Public receivingUdpClient As System.Net.Sockets.UdpClient
-
-    ''' <summary>
-    ''' Passed ByRef to UdpClient.Receive, which overwrites it with the sender of each datagram
-    ''' received.
-    ''' </summary>
-    Public myIpEndPoint As System.Net.IPEndPoint
 
     ''' <summary>
     ''' Reads the airflow sensor setup ("PEH|"). Returns False when offline, when nothing arrives,

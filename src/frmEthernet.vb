@@ -290,7 +290,7 @@ Partial Module frmEthernet
             End If
 
 
-            Dim mytimer As Double = Timer
+            Dim mytimer As Double = DateAndTime.Timer
             Dim myData As Byte = &HE6
 
             If status = True Then
@@ -436,7 +436,7 @@ Partial Module frmEthernet
                 counter = counter + 1
             End If
 
-            Dim mydoubleTime As Double = Timer - mytimer
+            Dim mydoubleTime As Double = DateAndTime.Timer - mytimer
 
             If passwordValidFlag = False Then
                 frmMain.UpdateStatusBar()

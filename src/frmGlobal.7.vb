@@ -1,16 +1,5 @@
 Partial Module frmGlobal
 
-    ''' <summary>
-    ''' These masks apply to both fuelDisable and ignitionDisable. Bit 14 has no name here, so
-    ''' setting it adds no reason line.
-    ''' </summary>
-    Public Const REV_LIMIT_BOOST_BIT As Integer = BIT8
-    Public Const ANALOG_CUT_1_BIT As Integer = BIT9
-    Public Const ANALOG_CUT_2_BIT As Integer = BIT10
-    Public Const ANALOG_CUT_3_BIT As Integer = BIT11
-    Public Const ANALOG_CUT_4_BIT As Integer = BIT12
-    Public Const MODEL_CUT_BIT As Integer = BIT13
-    Public Const SPEED_LIMIT_BIT As Integer = BIT15
 
     Public Sub computeNumberOfCoilsAndInjectors()
 

@@ -1,0 +1,3 @@
+Public Class ColorChooser1
+    Inherits System.Windows.Forms.ColorDialog
+End Class

@@ -1,0 +1,4 @@
+Public Class frmAboutBox
+    Inherits System.Windows.Forms.Form
+
+End Class
