@@ -468,13 +468,13 @@ Public Class frmTriggerDiagnostics
       ' if there is no cam sync, then don't show cam related Rows
       If mySyncSensorType = 0 Then
         .Rows(4).Visible = False
-        ' Hidden rows also get height 0, because ScalePlot reads row heights without checking
+        ' Hidden rows also get their least height (a row is never lower), because ScalePlot reads row heights without checking
         ' visibility.
-        .Rows(4).Height = 0 'turn off row
+        .Rows(4).Height = .Rows(4).MinimumHeight 'turn off row
         .Rows(5).Visible = False
-        .Rows(5).Height = 0 'turn off row
+        .Rows(5).Height = .Rows(5).MinimumHeight 'turn off row
         .Rows(6).Visible = False
-        .Rows(6).Height = 0 'turn off row
+        .Rows(6).Height = .Rows(6).MinimumHeight 'turn off row
       Else
         .Rows(4).Visible = True
         .Rows(4).Height = 90 'plot height includes gridlines
@@ -489,7 +489,7 @@ Public Class frmTriggerDiagnostics
       For i = 1 To myNumberOfInjectors
         If menuHideInjectors.Checked = True Then
           .Rows(6 + i).Visible = False
-          .Rows(6 + i).Height = 0 'turn off row
+          .Rows(6 + i).Height = .Rows(6 + i).MinimumHeight 'turn off row
         Else
           .Rows(6 + i).Visible = True
           .Rows(6 + i).Height = 30
@@ -499,13 +499,13 @@ Public Class frmTriggerDiagnostics
 
       For k = (myNumberOfInjectors + 1) To 8
         .Rows(6 + k).Visible = False
-        .Rows(6 + k).Height = 0 'turn off row
+        .Rows(6 + k).Height = .Rows(6 + k).MinimumHeight 'turn off row
       Next
 
       For l = 1 To myNumberOfCoils
         If menuHideCoils.Checked = True Then
           .Rows(14 + l).Visible = False
-          .Rows(14 + l).Height = 0
+          .Rows(14 + l).Height = .Rows(14 + l).MinimumHeight
         Else
           .Rows(14 + l).Visible = True
           .Rows(14 + l).Height = 30
@@ -513,7 +513,7 @@ Public Class frmTriggerDiagnostics
       Next
       For m = myNumberOfCoils + 1 To 8
         .Rows(14 + m).Visible = False
-        .Rows(14 + m).Height = 0
+        .Rows(14 + m).Height = .Rows(14 + m).MinimumHeight
       Next
 
       ' Scrolling works by hiding rows: the first VScrollBar1.Value visible plot rows below the
