@@ -1,0 +1,95 @@
+Imports System.Threading
+
+''' <summary>
+''' Runs the program's forms as the program does: on one thread with a message loop, so the
+''' default form instances (frmMain, frmMsg, ...) are the same for every test. Modal questions that
+''' the program asks are answered by Answer, which a test sets before the call that asks.
+''' </summary>
+Public Module UiThread
+    Private thread As Thread
+    Private host As Control
+    Private ReadOnly ready As New ManualResetEvent(False)
+    Private started As Boolean
+
+    ''' <summary>Button text to press on the next frmMsg question ("No", "Yes", "Direct", ...).</summary>
+    Public Answer As String = "No"
+
+    Private Sub Loop_()
+        host = New Control()
+        host.CreateControl()
+        Dim h = host.Handle
+        Dim t As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler t.Tick, AddressOf AnswerDialogs
+        t.Start()
+        ready.Set()
+        Application.Run()
+    End Sub
+
+    ''' <summary>Presses the answer on an open frmMsg and OK on the start-up disclaimer.</summary>
+    Private Sub AnswerDialogs(sender As Object, e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If Not f.Visible OrElse Not f.Modal Then Continue For
+            For Each b As Button In AllControls(f).OfType(Of Button)()
+                If b.Text.Replace("&", "") = If(TypeOf f Is frmMsg, Answer, "OK") Then
+                    b.PerformClick()
+                    Exit For
+                End If
+            Next
+        Next
+    End Sub
+
+    Private Iterator Function AllControls(c As Control) As IEnumerable(Of Control)
+        For Each child As Control In c.Controls
+            Yield child
+            For Each grandChild In AllControls(child)
+                Yield grandChild
+            Next
+        Next
+    End Function
+
+    ''' <summary>Runs work on the forms' thread and waits for it; its exception is rethrown here.</summary>
+    Public Sub Run(work As Action)
+        SyncLock ready
+            If thread Is Nothing Then
+                Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Path.GetTempPath(), "quateTra-tests-" & Process.GetCurrentProcess().Id))
+                thread = New Thread(AddressOf Loop_) With {.IsBackground = True}
+                thread.SetApartmentState(ApartmentState.STA)
+                thread.Start()
+                ready.WaitOne()
+            End If
+        End SyncLock
+        Dim failure As Exception = Nothing
+        host.Invoke(Sub()
+                        Try
+                            work()
+                        Catch ex As Exception
+                            failure = ex
+                        End Try
+                    End Sub)
+        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
+    End Sub
+
+    ''' <summary>Lets the message loop run for a while (timers, repaints, dialogs).</summary>
+    Public Sub Pump(milliseconds As Integer)
+        Dim stopAt = DateTime.Now.AddMilliseconds(milliseconds)
+        While DateTime.Now < stopAt
+            Application.DoEvents()
+            Thread.Sleep(10)
+        End While
+    End Sub
+
+    ''' <summary>Starts the program's main form once, as the program does: constructor and Load.</summary>
+    Public Function MainForm() As frmMain
+        Dim f As frmMain = Nothing
+        Run(Sub()
+                If Not started Then
+                    started = True
+                    Answer = "No"
+                    Global.quateTra.My.MyProject.Forms.frmMain.Show()
+                    Pump(200)
+                End If
+                f = Global.quateTra.My.MyProject.Forms.frmMain
+            End Sub)
+        Return f
+    End Function
+End Module
