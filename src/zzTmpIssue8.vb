@@ -1,6 +1,5 @@
+' TEMPORARY compile stand-ins: replace with the real members (issue 8), then delete this file.
 Partial Public Class frmMain
-    Public Function AskForPassword() As Boolean
-    End Function
     Private Sub SetupHelp()
     End Sub
     Private Sub fixVersionStuff(ByVal v As Integer)
