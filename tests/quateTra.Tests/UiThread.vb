@@ -25,16 +25,21 @@ Public Module UiThread
         Application.Run()
     End Sub
 
-    ''' <summary>Presses the answer on an open frmMsg and OK on the start-up disclaimer.</summary>
+    ''' <summary>The texts of the frmMsg messages shown so far.</summary>
+    Public ReadOnly Messages As New List(Of String)
+
+    ''' <summary>Presses the answer on an open frmMsg (OK where the answer is not offered) and OK on
+    ''' other modal forms such as the start-up disclaimer.</summary>
     Private Sub AnswerDialogs(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Visible OrElse Not f.Modal Then Continue For
-            For Each b As Button In AllControls(f).OfType(Of Button)()
-                If b.Text.Replace("&", "") = If(TypeOf f Is frmMsg, Answer, "OK") Then
-                    b.PerformClick()
-                    Exit For
-                End If
-            Next
+            Dim buttons = AllControls(f).OfType(Of Button)().Where(Function(b) b.Visible).ToList()
+            Dim pick = buttons.FirstOrDefault(Function(b) TypeOf f Is frmMsg AndAlso b.Text.Replace("&", "") = Answer)
+            If pick Is Nothing Then pick = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = "OK")
+            If pick IsNot Nothing Then
+                If TypeOf f Is frmMsg Then Messages.Add(CType(f, frmMsg).myMessageString)
+                pick.PerformClick()
+            End If
         Next
     End Sub
 
