@@ -72,6 +72,17 @@ Partial Public Class frmMain
         End If
     End Sub
 
+    ''' <summary>
+    ''' Points the help provider at the help file beside the program and gives the main window its
+    ''' topic. The other windows set their own topics on myHelp; F1 on any of them reaches
+    ''' displayHelp through MyHelpProvider.GetHelpString.
+    ''' </summary>
+    Private Sub SetupHelp()
+        myHelp.HelpNamespace = startUpDirectory & "\" & HELP_FILE_NAME_CHM
+        helpFileExists = My.Computer.FileSystem.FileExists(myHelp.HelpNamespace)
+        myHelp.SetHelpString(Me, CStr(TOPIC_MAIN_MENU))
+    End Sub
+
     Private Sub menuSystemInfo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuSystemInfo.Click
         ' MdiParent must be set before Show so the window opens inside the main window.
         frmSystem.MdiParent = Me
@@ -103,6 +114,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub menuUser3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuUser3.Click
+        openUser(3)
     End Sub
     Private Sub menuUser4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuUser4.Click
         openUser(4)

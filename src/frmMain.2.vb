@@ -265,6 +265,7 @@ Partial Public Class frmMain
         myFeaturesIndex = MY_FEATURES_INDEX_SP
         If Not ecuOnline Then
             If displayOfflineScreenFlag Then
+                frmOffline.ShowDialog(Me)
             End If
             ConfigMonitorBasedOnHardware()
         End If

@@ -224,10 +224,10 @@ Partial Public Class frmMain
             If StartingPosition > 0 Then
                 junkBytes = myBr.ReadBytes(StartingPosition)
             End If
-            ' The header is read as 51 characters, and only the first 33 are compared with the
-            ' known file signatures.
+            ' The header is read as 51 characters, and only the first 17, the length of each
+            ' known file signature, are compared with them.
             MyString = CStr(CType(myBr.ReadChars(51), String))
-            MyString = Microsoft.VisualBasic.Left(MyString, 33)
+            MyString = Microsoft.VisualBasic.Left(MyString, 17)
             If StrComp("EvriVex Data File", MyString) = 0 Or StrComp("EvriVex File (V3.", MyString) = 0 Or StrComp("EvriVex File (V4.", MyString) = 0 Or StrComp("EvriVex File (V5.", MyString) = 0 Then
                 ' Three bytes follow the signature: the format version, numBytes, and one byte
                 ' read only to move past it. numBytes is handed to the version reader and picks

@@ -1126,7 +1126,7 @@ Partial Public Class frmMain
                     frmGlobal.engineData.lambdaStfGain = bReader.ReadByte()
                     frmGlobal.engineData.digitalInputFuelCompEnable = bReader.ReadByte()
                     frmGlobal.engineData.digitalInputFuelCompFilter = bReader.ReadByte()
-                    frmGlobal.engineData.digitalInputFuelCompFilter = bReader.ReadByte()
+                    frmGlobal.engineData.digitalInputFuelCompInvertFlag = bReader.ReadByte()
 
                     For i = 0 To 6
                         frmGlobal.engineData.digitalInputFuelComp(i) = bReader.ReadInt16()
@@ -1134,7 +1134,7 @@ Partial Public Class frmMain
 
                     frmGlobal.engineData.digitalInputIgnCompEnable = bReader.ReadByte()
                     frmGlobal.engineData.digitalInputIgnCompFilter = bReader.ReadByte()
-                    frmGlobal.engineData.digitalInputIgnCompFilter = bReader.ReadByte()
+                    frmGlobal.engineData.digitalInputIgnCompInvertFlag = bReader.ReadByte()
                     For i = 0 To 6
                         frmGlobal.engineData.digitalInputIgnComp(i) = bReader.ReadInt16()
                     Next
@@ -1301,6 +1301,178 @@ Partial Public Class frmMain
         End If
 
     End Function
+
+    ''' <summary>
+    ''' Gives the fields that an older layout does not hold their start-up values from InitData, so
+    ''' they do not keep whatever was loaded before. fixVersion is the layout flag plus 1; each
+    ''' older layout also lacks everything the newer ones added, so the steps run on from it.
+    ''' </summary>
+    Private Sub fixVersionStuff(ByVal fixVersion As Integer)
+        Dim i As Integer
+        Dim j As Integer
+        Dim k As Integer
+
+        With frmGlobal.engineData
+            If fixVersion <= 1 Then
+                .slArmChannel = SL_CHANNEL_DIGITAL_INPUT_5
+                .slArmInvertFlag = 0
+                .slChannel = SL_CHANNEL_1
+                .slDeadBand = 29
+                .slDistance = 262
+                .slEnable = 0
+                .slFilterType = 3
+                .slMaxSpeed = 440
+                .slPulses = 12
+                .slType = 0
+                For i = 0 To 4
+                    .chargeTimeVoltArray(i) = BatteryVoltsToEcuUnits(16.0! - 2 * i)
+                    .chargeTimeRpmArray(i) = CUShort(1000 * i)
+                    For j = 0 To 4
+                        .chargeTimeValueArray(i, j) = 0
+                    Next
+                Next
+                .airTempSensorOutOfRangeValue = TemperatureToEcuUnits(68.0!)
+                .waterTempSensorOutOfRangeValue = TemperatureToEcuUnits(180.0!)
+                .mapSensorOutOfRangeValue = PressureToEcuUnits(14.7!)
+                .tpsSensorOutOfRangeValue = PercentToEcuUnits(0.0)
+                .barometerSensorOutOfRangeValue = PressureToEcuUnits(14.7!)
+                .lambda1SensorOutOfRangeValue = LambdaToEcuUnits(1.0, False)
+                .lambda2SensorOutOfRangeValue = LambdaToEcuUnits(1.0, False)
+                .mafSensorOutOfRangeValue = 0
+                For i = 2 To 4
+                    .canBusChannelList(i) = 0
+                Next
+                For i = 0 To 7
+                    .canBusChannelMapping(i) = 0
+                    .analogChannelCalRange(i) = 3
+                    .analogChannelCalVoltage1(i) = VoltsToEcuUnits(0.0!, 5.0!)
+                    .analogChannelCalVoltage2(i) = VoltsToEcuUnits(5.0!, 5.0!)
+                    .analogChannelCalValue1(i) = 0
+                    .analogChannelCalValue2(i) = 5000
+                    .lcIgnitionCompArray(i) = AngleToEcuUnits(0.0!)
+                Next
+                For i = 0 To UBound(.pComp)
+                    For j = 0 To UBound(.pComp(i).tpsArray)
+                        .pComp(i).tpsArray(j) = PercentToEcuUnits(100 - j * 25)
+                    Next
+                    For j = 0 To UBound(.pComp(i).pressureArray)
+                        .pComp(i).pressureArray(j) = PressureToEcuUnits(CInt(2 * j))
+                    Next
+                    For j = 0 To UBound(.pComp(i).array, 1)
+                        For k = 0 To UBound(.pComp(i).array, 2)
+                            .pComp(i).array(j, k) = PercentToEcuUnits(100)
+                        Next
+                    Next
+                Next
+                .canBusType = 0
+                For i = 0 To UBound(.pwm)
+                    .pwm(i).closedLoopFlag = 0
+                    .pwm(i).closedLoopType = PWM_CLOSED_LOOP_TYPE_ANALOG_1
+                    .pwm(i).gainP = 1
+                    .pwm(i).gainI = 0
+                    .pwm(i).gainD = 0
+                    .pwm(i).maxPwm = 100
+                    .pwm(i).minPwm = 0
+                    .pwm(i).filter = 0
+                    .pwm(i).deadBand = CShort(VoltsToEcuUnits(0.1!, 5.0!))
+                    .pwm(i).direction = 0
+                Next
+                .lambdaMinLtfTemp = 100
+                For i = 15 To 19
+                    .dataAcqSaveList(i) = 0
+                Next
+                .lcArmValue = 0
+                .lcStartValue = 0
+                .systemDistanceType = 0
+                .tcArmChannel = 0
+                .tcArmInvertFlag = 0
+                .tcArmValue = 0
+                .tachDutyFlag = 0
+                .lambdaStfGain = 0
+                .digitalInputFuelCompEnable = 0
+                .digitalInputFuelCompFilter = 0
+                .digitalInputFuelCompInvertFlag = 0
+                .digitalInputIgnCompEnable = 0
+                .digitalInputIgnCompFilter = 0
+                .digitalInputIgnCompInvertFlag = 0
+                For i = 0 To 6
+                    .digitalInputFuelComp(i) = PercentToEcuUnits(100%)
+                    .digitalInputIgnComp(i) = AngleToEcuUnits(0.0!)
+                Next
+                .random2SyncEnable = 0
+                .uavCylinderTemp1Channel = 0
+                .uavCylinderTemp2Channel = 0
+                .uavExhaustTemp1Channel = 0
+                .uavExhaustTemp2Channel = 0
+                .barometerRefToManifoldFlag = 0
+            End If
+
+            If fixVersion <= 2 Then
+                For i = 0 To UBound(.pwm)
+                    For j = 0 To 3
+                        .pwm(i).feedForwardPwmArray(j) = 0
+                        .pwm(i).feedForwardRefArray(j) = CByte(j * 32)
+                    Next
+                    .pwm(i).disableValue = 0
+                Next
+                .iacFiveWireUserOtherPortsFlag = 0
+                .iacAdaptiveEnable = 0
+                .iacAdaptiveMinTemp = TemperatureToEcuUnits(180.0!)
+                .iacAdaptiveMaxTemp = TemperatureToEcuUnits(200.0!)
+                .iacAdaptivePosition = 20
+                For i = 0 To 7
+                    .decelBaseArray(i) = PercentToEcuUnits(100.0!)
+                    .decelRateArray(i) = CShort(-1010 + i * 140)
+                Next
+                .accelMinLoad = PercentToEcuUnits(2.0!)
+                .lambdaTempSensorType = 0
+                .decelMinRpm = 0
+                .iacRangeExtender = IAC_RANGE_ENTENDER_OFF
+            End If
+
+            If fixVersion <= 3 Then
+                For i = 0 To 7
+                    .decelTimeArray(i) = CShort(TimeToEcuUnits(i))
+                    .decelLoadCompArray(i) = PercentToEcuUnits(100.0!)
+                    .decelTempCompArray(i) = PercentToEcuUnits(100.0!)
+                    .decelRpmCompArray(i) = PercentToEcuUnits(100.0!)
+                Next
+                .airTempAnalogCal1 = TemperatureToEcuUnits(266.0!)
+                .airTempAnalogCal2 = TemperatureToEcuUnits(2012.0!)
+                .waterTempAnalogCal1 = TemperatureToEcuUnits(266.0!)
+                .waterTempAnalogCal2 = TemperatureToEcuUnits(2012.0!)
+                .lambdaTransportValue(0) = 10
+                .lambdaTransportValue(1) = 5
+                .lambdaTransportValue(2) = 2
+                .lambdaTransportValue(3) = 2
+                .lambdaTransportLoad(0) = PercentToEcuUnits(0)
+                .lambdaTransportLoad(1) = PercentToEcuUnits(25)
+                .lambdaTransportLoad(2) = PercentToEcuUnits(50)
+                .lambdaTransportLoad(3) = PercentToEcuUnits(100)
+                .airTempSensorChannel = 1
+                .waterTempSensorChannel = 1
+                .iacUpdateRatePark = TimeToEcuUnits(0.1!)
+                .iacUpdateRateIncrease = TimeToEcuUnits(0.1!)
+                .iacUpdateRateDecrease = TimeToEcuUnits(0.5!)
+                For i = 20 To 22
+                    .dataAcqSaveList(i) = 0
+                Next
+                .accelFilterType = 0
+                .user1TempEnable = 0
+                .user2TempEnable = 0
+                .fuelPumpPrimeTime = TimeToEcuUnits(6.0!)
+                .digitalOutputOverCurrentOverrideFlag = 0
+                .iacResetHomeChannel = 0
+                .oilInjectionEnable = 0
+                .oilInjectionChannel = 0
+                .oilInjectionPulseWidth = 160
+                For i = 0 To 16
+                    .oilInjectionRpmArray(i) = CShort(i * 500)
+                    .oilInjectionPulseArray(i) = CShort(i * 20)
+                Next
+            End If
+        End With
+    End Sub
 #End Region
 
 End Class

@@ -278,6 +278,39 @@ Partial Public Class frmSetup
 
     End Sub
 
+    Private chargeMethodCombo As New MyComboBox
+
+    ''' <summary>
+    ''' The 140 x 90 charge frame holds the charge method and the Configure button that opens the
+    ''' charge table. The five single charge time boxes of the designer do not fit and stay hidden.
+    ''' engineData holds no method, only times, so the list shows time and cannot be changed.
+    ''' </summary>
+    Private Sub setupChargeMethod()
+        Dim index As Integer
+
+        For Each c As Control In ChargeTimeFrame.Controls
+            c.Visible = False
+        Next
+        ChargeTimeFrame.Controls.Add(chargeMethodCombo)
+
+        With chargeMethodCombo
+            .MyFormatFlag = TextFormatFlags.HorizontalCenter
+            .Location = New Point(10, 25)
+            .Width = 120
+            .Font = New Font("Arial", fontSize8, FontStyle.Regular)
+            .Items.Clear()
+            For index = 0 To UBound(chargeMethodTypeArray)
+                .Items.Add(chargeMethodTypeArray(index))
+            Next index
+            .SelectedIndex = 0
+            .Enabled = False
+            .Visible = True
+        End With
+
+        ChargeTimeButton.Location = New Point((ChargeTimeFrame.Width - ChargeTimeButton.Width) \ 2, chargeMethodCombo.Bottom + 10)
+        ChargeTimeButton.Visible = True
+    End Sub
+
     ''' <summary>
     ''' Builds both staging lists from the table breakpoints. Each entry is the midpoint between two
     ''' neighbouring breakpoints, so an axis with N breakpoints gives N-1 choices, followed by "Not
