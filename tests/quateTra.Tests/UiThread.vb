@@ -1,5 +1,8 @@
 Imports System.Threading
 
+' All tests share the one UI thread and the program's global state, so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Runs the program's forms as the program does: on one thread with a message loop, so the
 ''' default form instances (frmMain, frmMsg, ...) are the same for every test. Modal questions that
@@ -88,10 +91,10 @@ Public Module UiThread
         Dim f As frmMain = Nothing
         Run(Sub()
                 If Not started Then
-                    started = True
                     Answer = "No"
                     Global.quateTra.My.MyProject.Forms.frmMain.Show()
                     Pump(200)
+                    started = True
                 End If
                 f = Global.quateTra.My.MyProject.Forms.frmMain
             End Sub)
