@@ -873,4 +873,167 @@ ErrorHandler:
     End Sub
 #End Region
 
+#Region "Menu: Export/Import CSV"
+    Private Sub ExportFuelMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExportFuelMenu.Click
+        ExportCsvFile(1)
+    End Sub
+    Private Sub ExportIgnitionMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExportIgnitionMenu.Click
+        ExportCsvFile(2)
+    End Sub
+    Private Sub ExportDesiredLambdaMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExportDesiredLambdaMenu.Click
+        ExportCsvFile(3)
+    End Sub
+    Private Sub ImportFuelMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ImportFuelMenu.Click
+        ImportCsvFile(1)
+    End Sub
+    Private Sub ImportIgnitionMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ImportIgnitionMenu.Click
+        ImportCsvFile(2)
+    End Sub
+    Private Sub ImportDesiredLambdaMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ImportDesiredLambdaMenu.Click
+        ImportCsvFile(3)
+    End Sub
+
+    ''' <summary>
+    ''' The index picks the table as in SendDataToECU: 1 fuel, 2 ignition, 3 desired lambda. The
+    ''' file holds the table in its user units as the grid shows it: a header row of the rpm
+    ''' labels, then one row per load point led by its load label.
+    ''' </summary>
+    Private Sub ExportCsvFile(ByVal index As Integer)
+        Dim fd As SaveFileDialog = New SaveFileDialog()
+        Dim myString As String
+        Dim row, col As Integer
+
+        If usingSecondaryTablesFlag Then
+            myMsgBox("Please Change to the Primary Tables before you export a table!", myMsgBoxType.Ok)
+        Else
+            fd.InitialDirectory = directoryForCsv
+            fd.Filter = "csv Files (*.csv)|*.csv|All Files (*.*)|*.*"
+            fd.DefaultExt = "csv"
+
+            If fd.ShowDialog(Me) = DialogResult.OK Then
+                directoryForCsv = System.IO.Path.GetDirectoryName(fd.FileName)
+                Using sw As New System.IO.StreamWriter(fd.FileName)
+                    sw.WriteLine("," & String.Join(",", arrayData.rpmLabels))
+                    For row = 0 To arrayData.loadPoints
+                        myString = arrayData.loadLabels(row)
+                        For col = 0 To arrayData.rpmPoints
+                            Select Case index
+                                Case 1
+                                    myString &= "," & EcuUnitsToFuelTime(arrayData.fuel.raw(col, row)).ToString(arrayData.fuel.format)
+                                Case 2
+                                    myString &= "," & EcuUnitsToIgnitionAngle(arrayData.ignition.raw(col, row)).ToString(arrayData.ignition.format)
+                                Case 3
+                                    myString &= "," & EcuUnitsToLambdaByte(arrayData.desiredLambda.raw(col, row)).ToString(arrayData.desiredLambda.format)
+                            End Select
+                        Next
+                        sw.WriteLine(myString)
+                    Next
+                End Using
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Reads a file laid out as ExportCsvFile writes it. Nothing changes unless both axes match
+    ''' the current labels and every value parses. Online, the new table is sent at once.
+    ''' </summary>
+    Private Sub ImportCsvFile(ByVal index As Integer)
+        Dim fd As OpenFileDialog = New OpenFileDialog()
+        Dim lines() As String
+        Dim cells() As String
+        Dim table(arrayData.rpmPoints, arrayData.loadPoints) As UShort
+        Dim value As Single
+        Dim row, col As Integer
+
+        If usingSecondaryTablesFlag Then
+            myMsgBox("Please Change to the Primary Tables before you import a table!", myMsgBoxType.Ok)
+            Exit Sub
+        End If
+        fd.InitialDirectory = directoryForCsv
+        fd.Filter = "csv Files (*.csv)|*.csv|All Files (*.*)|*.*"
+        If fd.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+
+        directoryForCsv = System.IO.Path.GetDirectoryName(fd.FileName)
+        lines = System.IO.File.ReadAllLines(fd.FileName)
+        If lines.Length < arrayData.loadPoints + 2 OrElse lines(0) <> "," & String.Join(",", arrayData.rpmLabels) Then
+            myMsgBox("The rpm axis of this file does not match the table!", myMsgBoxType.Ok)
+            Exit Sub
+        End If
+
+        For row = 0 To arrayData.loadPoints
+            cells = lines(row + 1).Split(","c)
+            If cells.Length <> arrayData.rpmPoints + 2 OrElse cells(0) <> arrayData.loadLabels(row) Then
+                myMsgBox("The load axis of this file does not match the table!", myMsgBoxType.Ok)
+                Exit Sub
+            End If
+            For col = 0 To arrayData.rpmPoints
+                If Not Single.TryParse(cells(col + 1), value) Then
+                    myMsgBox("Bad value at load " & cells(0) & ", rpm " & arrayData.rpmLabels(col) & "!", myMsgBoxType.Ok)
+                    Exit Sub
+                End If
+                Select Case index
+                    Case 1
+                        table(col, row) = FuelTimeToEcuUnits(value)
+                    Case 2
+                        table(col, row) = IgnitionAngleToEcuUnits(value)
+                    Case 3
+                        table(col, row) = LambdaByteToEcuUnits(value)
+                End Select
+            Next
+        Next
+
+        Select Case index
+            Case 1
+                arrayData.fuel.raw = table
+                If frmFuelGrid.Visible Then frmFuelGrid.LoadData()
+            Case 2
+                arrayData.ignition.raw = table
+                If frmIgnitionGrid.Visible Then frmIgnitionGrid.LoadData()
+            Case 3
+                arrayData.desiredLambda.raw = table
+                If frmDesiredLambdaGrid.Visible Then frmDesiredLambdaGrid.LoadData()
+        End Select
+        If ecuOnline Then SendDataToECU(index)
+    End Sub
+#End Region
+
+#Region "Menu: Password Protect ECU"
+    ''' <summary>
+    ''' GetEcuData calls this when the ECU holds a password. frmGetPassword leaves what was typed
+    ''' in passwordGuessArray, and only an exact match with passwordArray gives True.
+    ''' </summary>
+    Public Function AskForPassword() As Boolean
+        getPasswordText = "This ECU is Password Protected!"
+        frmGetPassword.ShowDialog(Me)
+        frmGetPassword.Dispose()
+
+        Return System.Linq.Enumerable.SequenceEqual(arrayData.passwordGuessArray, arrayData.passwordArray)
+    End Function
+
+    ''' <summary>
+    ''' The new password is asked for twice and kept only when both entries are the same. A blank
+    ''' entry is stored as eight spaces, which the ECU takes as no password.
+    ''' </summary>
+    Private Sub MenuPassword_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuPassword.Click
+        Dim firstEntry() As Byte
+
+        getPasswordText = "Enter the new ECU password (blank for none):"
+        frmGetPassword.ShowDialog(Me)
+        firstEntry = arrayData.passwordGuessArray
+        frmGetPassword.Dispose()
+
+        getPasswordText = "Enter the new ECU password again to confirm:"
+        frmGetPassword.ShowDialog(Me)
+        frmGetPassword.Dispose()
+
+        If System.Linq.Enumerable.SequenceEqual(firstEntry, arrayData.passwordGuessArray) Then
+            arrayData.passwordArray = arrayData.passwordGuessArray
+            ' Bytes 635 to 650 of the extra array hold the password.
+            If Not frmEthernet.WriteExtraArray(635, 650) Then myMsgBox("Data Write Error!", myMsgBoxType.Critical)
+        Else
+            myMsgBox("Passwords not the same!", myMsgBoxType.Ok)
+        End If
+    End Sub
+#End Region
+
 End Class

@@ -1,0 +1,109 @@
+Public Class CsvAndPasswordTests
+    Private Shared Function AllIn(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllIn(x)))
+    End Function
+
+    ''' <summary>Types fileName into the program's next file dialog and presses its Open or Save.</summary>
+    Private Shared Sub AnswerFileDialog(fileName As String)
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal).ToList()
+                                   Dim box = AllIn(f).OfType(Of ComboBox)().FirstOrDefault(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown)
+                                   Dim b = AllIn(f).OfType(Of Button)().FirstOrDefault(Function(x) {"Open", "Save"}.Contains(x.Text.Replace("&", "")))
+                                   If box IsNot Nothing AndAlso b IsNot Nothing Then
+                                       t.Dispose()
+                                       box.Text = fileName
+                                       b.PerformClick()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+    End Sub
+
+    ''' <summary>Types into the next frmGetPassword dialogs as a user does: the text in the box, then
+    ''' the focus on to OK; the next one is readied when the dialog before it is disposed.</summary>
+    Private Shared Sub TypePassword(ParamArray typed() As String)
+        Dim dlg = Global.quateTra.My.MyProject.Forms.frmGetPassword
+        AddHandler dlg.Shown, Sub()
+                                  Dim box = AllIn(dlg).OfType(Of TextBox)().First()
+                                  box.Text = typed(0)
+                                  box.Focus()
+                                  AllIn(dlg).OfType(Of Button)().First().Focus()
+                              End Sub
+        If typed.Length > 1 Then AddHandler dlg.Disposed, Sub() TypePassword(typed.Skip(1).ToArray())
+    End Sub
+
+    Private Shared Function Table(index As Integer) As UShort(,)
+        Return {arrayData.fuel.raw, arrayData.ignition.raw, arrayData.desiredLambda.raw}(index - 1)
+    End Function
+
+    <Theory>
+    <InlineData(1)>
+    <InlineData(2)>
+    <InlineData(3)>
+    Public Sub ExportedTableImportsBackTheSame(index As Integer)
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim file = Path.Combine(Path.GetTempPath(), "csv-" & Guid.NewGuid().ToString("N") & ".csv")
+                         Dim values = {100US, 30US, 85US}(index - 1)
+                         Dim t = Table(index)
+                         Dim saved = CType(t.Clone(), UShort(,))
+                         For c = 0 To arrayData.rpmPoints
+                             For r = 0 To arrayData.loadPoints
+                                 t(c, r) = CUShort(values + (c + r) Mod 20)
+                             Next
+                         Next
+                         Dim before = CType(t.Clone(), UShort(,))
+                         AnswerFileDialog(file)
+                         Call {f.ExportFuelMenu, f.ExportIgnitionMenu, f.ExportDesiredLambdaMenu}(index - 1).PerformClick()
+                         Array.Clear(t, 0, t.Length)
+                         AnswerFileDialog(file)
+                         Call {f.ImportFuelMenu, f.ImportIgnitionMenu, f.ImportDesiredLambdaMenu}(index - 1).PerformClick()
+                         IO.File.Delete(file)
+                         Assert.Equal(before, Table(index))
+                         Array.Copy(saved, Table(index), saved.Length)
+                     End Sub)
+    End Sub
+
+    <Theory>
+    <InlineData("rpm")>
+    <InlineData("load")>
+    <InlineData("value")>
+    Public Sub FileWithOtherAxesOrBadValueIsRefused(fault As String)
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim file = Path.Combine(Path.GetTempPath(), "csv-" & Guid.NewGuid().ToString("N") & ".csv")
+                         AnswerFileDialog(file)
+                         f.ExportFuelMenu.PerformClick()
+                         Dim lines = IO.File.ReadAllLines(file)
+                         Select Case fault
+                             Case "rpm" : lines(0) = lines(0).Replace("," & arrayData.rpmLabels(3) & ",", ",9999,")
+                             Case "load" : lines(5) = "-1" & lines(5).Substring(lines(5).IndexOf(","c))
+                             Case "value" : lines(5) = lines(5).Substring(0, lines(5).LastIndexOf(","c)) & ",abc"
+                         End Select
+                         IO.File.WriteAllLines(file, lines)
+                         Dim saved = arrayData.fuel.raw(0, 0)
+                         arrayData.fuel.raw(0, 0) = CUShort((saved + 1) Mod 256)
+                         Dim before = CType(arrayData.fuel.raw.Clone(), UShort(,))
+                         AnswerFileDialog(file)
+                         f.ImportFuelMenu.PerformClick()
+                         IO.File.Delete(file)
+                         Assert.Equal(before, arrayData.fuel.raw)
+                         arrayData.fuel.raw(0, 0) = saved
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AskForPasswordTakesOnlyTheRightPassword()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim saved = arrayData.passwordArray
+                         arrayData.passwordArray = Text.Encoding.Unicode.GetBytes("secret  ")
+                         TypePassword("secret")
+                         Assert.True(f.AskForPassword())
+                         TypePassword("secrex")
+                         Assert.False(f.AskForPassword())
+                         arrayData.passwordArray = saved
+                     End Sub)
+    End Sub
+End Class
