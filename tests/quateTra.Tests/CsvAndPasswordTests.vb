@@ -106,4 +106,25 @@ Public Class CsvAndPasswordTests
                          arrayData.passwordArray = saved
                      End Sub)
     End Sub
+
+    <Fact>
+    Public Sub PasswordSetThroughTheMenuIsAskedAtTheNextFindEcu()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Assert.True(EcuStandIn.Connect())
+                         TypePassword("tune42", "tune42")
+                         f.MenuPassword.PerformClick()
+                         Try
+                             TypePassword("tune43")
+                             Assert.True(EcuStandIn.Connect())
+                             Assert.False(frmGlobal.passwordValidFlag)
+                             TypePassword("tune42")
+                             Assert.True(EcuStandIn.Connect())
+                             Assert.True(frmGlobal.passwordValidFlag)
+                         Finally
+                             TypePassword("", "")
+                             f.MenuPassword.PerformClick()
+                         End Try
+                     End Sub)
+    End Sub
 End Class
