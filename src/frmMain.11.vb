@@ -319,7 +319,7 @@ Partial Public Class frmMain
             Case COMP3_WINDOW
                 frmCompArray(3).Visible = False
             Case 83
-                frmCompArray(0).Visible = False
+                frmCompBArray(0).Visible = False
             Case 84
                 frmCompBArray(1).Visible = False
             Case USER0_WINDOW

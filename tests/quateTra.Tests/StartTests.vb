@@ -11,4 +11,18 @@ Public Class StartTests
                          Assert.Contains("Help", names)
                      End Sub)
     End Sub
+
+    <Fact>
+    Public Sub CloseCurrentWindowHidesTheBaroCompensationWindowThatHasFocus()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         f.OpenCompA(0)
+                         f.OpenCompB(0)
+                         frmGlobal.windowWithFocus = FormEnum.frmFuelBaroCompGrid
+                         f.menuCloseCurrentWindow.PerformClick()
+                         Assert.False(f.frmCompBArray(0).Visible)
+                         Assert.True(f.frmCompArray(0).Visible)
+                         f.frmCompArray(0).Visible = False
+                     End Sub)
+    End Sub
 End Class
