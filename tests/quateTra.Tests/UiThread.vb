@@ -97,6 +97,11 @@ Public Module UiThread
                     started = True
                 End If
                 f = Global.quateTra.My.MyProject.Forms.frmMain
+                ' Each test begins offline, whatever a test before it connected to.
+                If frmGlobal.ecuOnline Then
+                    frmGlobal.ecuOnline = False
+                    f.UpdateStatusBar()
+                End If
             End Sub)
         Return f
     End Function
