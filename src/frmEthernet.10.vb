@@ -698,11 +698,12 @@ Partial Module frmEthernet
                     engineData.user(ind).channel = byteResponseArray(6)
                     previousBytes = 7
                     j = UBound(engineData.user(ind).channelArray)
-                    ' In the reply each step holds channelArray first, then typeArray. The loop
-                    ' bound comes from channelArray, so typeArray must be at least as long.
+                    ' In the reply each step holds typeArray first, then channelArray, as
+                    ' WriteUserArrays sends them. The loop bound comes from channelArray, so
+                    ' typeArray must be at least as long.
                     For ii = 0 To j
-                        engineData.user(ind).channelArray(ii) = SignedIntConversion(byteResponseArray(previousBytes), byteResponseArray(previousBytes + 1))
-                        engineData.user(ind).typeArray(ii) = SignedIntConversion(byteResponseArray(previousBytes + 2), byteResponseArray(previousBytes + 3))
+                        engineData.user(ind).typeArray(ii) = SignedIntConversion(byteResponseArray(previousBytes), byteResponseArray(previousBytes + 1))
+                        engineData.user(ind).channelArray(ii) = SignedIntConversion(byteResponseArray(previousBytes + 2), byteResponseArray(previousBytes + 3))
                         previousBytes += 4
                     Next ii
                     For ii = 0 To 7

@@ -812,7 +812,9 @@ Public Class frmFactors
 
                 Else
                     graphData.dataY(i) = 0
-                    myLabels(i).Visible = False
+                    ' Row 0 stays shown when it carries the "No Factors Defined" message below;
+                    ' hiding and showing it again on every paint made the window paint without end.
+                    myLabels(i).Visible = (i = 0 And rowCount < 1)
                     myLabels1(i).Visible = False
                     mylabels2(i).Visible = False
 

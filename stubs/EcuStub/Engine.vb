@@ -13,10 +13,15 @@ Partial Public Class Ecu
     Private powerOnCount As Integer = 1
     Private ReadOnly counters(199) As Byte  ' event counters as 0x31 replies them
 
-    ' Data logger: records of timer (800 counts/s), rpm, TPS and MAP, 10 a second, 32 to a page.
-    Private Const LogPageCount As Integer = 64
-    Private Const LogRate As Double = 10.0
-    Private Const RecordSize As Integer = 8
+    ' Data logger: on the 32768 pages the program reads, as many whole records to a page as fit.
+    ' A record is the timer (800 counts/s), then one word for each channel of the save list the
+    ' program sent in its last setup write (0x1E, WriteSetupBlock), two for fuel consumption: rpm,
+    ' TPS and MAP carry their values, the other channels 0. Records come at the update rate sent
+    ' there too.
+    Private Const LogPageCount As Integer = 32768
+    Private Shared ReadOnly SaveListAt As Integer() = {137, 138, 139, 140, 179, 180, 181, 182, 196, 225, 226, 227,
+                                                       305, 306, 307, 312, 313, 314, 315, 316, 325, 326}
+    Private Shared ReadOnly LogRates As Double() = {100, 50, 33, 25, 20, 10, 1}
     Private ReadOnly logPages(LogPageCount - 1)() As Byte
     Private logPage As Integer
     Private logPos As Integer
@@ -102,6 +107,7 @@ Partial Public Class Ecu
             Case &H30 ' '0' reset counters, flag W[6]; 9 also clears the power-on count
                 Array.Clear(counters, 5, 142)
                 If Arg(w, 6) = 9 Then powerOnCount = 0
+                Program.Log("counters reset (flag " & Arg(w, 6) & ")")
                 If Arg(w, 6) = 6 Then Return New Byte() {&H50, &H45, cmd, &H7C, 1, &H55}
                 Return Ok()
             Case &H43 ' 'C' data expander live: one signed word (mV) for each of 12 channels
@@ -158,7 +164,7 @@ Partial Public Class Ecu
                     LogCatchUp(t)
                     logEvent = 2
                 Else
-                    If logStarts.Count > 0 Then LogWrite(New Byte(RecordSize - 1) {}) ' marker: a new file starts
+                    If logStarts.Count > 0 Then LogWrite(New Byte(LogRecord(Simulate(t), t).Length - 1) {}) ' marker: a new file starts
                     logStarts.Add(logPage)
                     logEvent = 3
                     logNextAt = t
@@ -203,6 +209,7 @@ Partial Public Class Ecu
         r(48) = CByte(3 Or If(tablesChanged, 4, 0) Or If(secondary, 8, 0)) ' bit 0 running, bit 1 no hardware fault
         tablesChanged = False
         r(49) = CByte(s.Load1) : r(50) = CByte(s.Load2) : r(51) = CByte(s.Rpm1) : r(52) = CByte(s.Rpm2)
+        r(53) = 1                                     ' p2SystemStatus bit 0: the configuration is valid
         r(57) = 255 : r(58) = 255                     ' digital outputs enabled
         PutWord(r, 60, 500 + s.Tps * 4)                ' TPS volts, thousandths
         PutWord(r, 62, Math.Min(10000, CInt(fuel * s.Rpm / 1200.0))) ' injector duty, hundredths of a %
@@ -238,25 +245,44 @@ Partial Public Class Ecu
     Private Sub LogCatchUp(ByVal t As Double)
         If logEvent <> 3 Then Return
         Dim n As Integer = 0
+        Dim rate As Byte = SetupByte(183)
         While logNextAt <= t AndAlso n < 600
-            Dim s As State = Simulate(logNextAt)
-            Dim rec(RecordSize - 1) As Byte
-            PutWord(rec, 0, CInt(logNextAt * 800) Mod 65536)
-            PutWord(rec, 2, s.Rpm)
-            PutWord(rec, 4, s.Tps)
-            PutWord(rec, 6, s.Map)
-            LogWrite(rec)
-            logNextAt += 1 / LogRate
+            LogWrite(LogRecord(Simulate(logNextAt), logNextAt))
+            logNextAt += 1 / If(rate < LogRates.Length, LogRates(rate), 100)
             n += 1
         End While
         If logNextAt <= t Then logNextAt = t
     End Sub
 
+    ''' <summary>Byte i of the program's last setup write (0x1E), 0 before the first.</summary>
+    Private Function SetupByte(ByVal i As Integer) As Byte
+        Dim w As Byte() = Nothing
+        If mem.TryGetValue("1E", w) AndAlso i < w.Length Then Return w(i)
+        Return 0
+    End Function
+
+    Private Function SaveList(ByVal i As Integer) As Byte
+        Return SetupByte(SaveListAt(i))
+    End Function
+
+    Private Function LogRecord(ByVal s As State, ByVal t As Double) As Byte()
+        Dim rec As New List(Of Byte)
+        Dim timer As Integer = CInt(t * 800) Mod 65536
+        rec.Add(CByte(timer \ 256)) : rec.Add(CByte(timer Mod 256))
+        For bit As Integer = 0 To 22 * 8 - 1
+            If (SaveList(bit \ 8) And (1 << (bit Mod 8))) = 0 Then Continue For
+            Dim value As Integer = If(bit = 0, s.Rpm, If(bit = 4, s.Tps, If(bit = 6, s.Map, 0)))
+            rec.Add(CByte(value \ 256)) : rec.Add(CByte(value Mod 256))
+            If bit = 14 Then rec.Add(0) : rec.Add(0)
+        Next
+        Return rec.ToArray()
+    End Function
+
     Private Sub LogWrite(ByVal rec As Byte())
         If logPages(logPage) Is Nothing Then logPages(logPage) = ErasedPage()
-        Array.Copy(rec, 0, logPages(logPage), logPos, RecordSize)
-        logPos += RecordSize
-        If logPos + RecordSize > 256 Then
+        Array.Copy(rec, 0, logPages(logPage), logPos, rec.Length)
+        logPos += rec.Length
+        If logPos + rec.Length > 256 Then
             logPos = 0
             logPage += 1
             If logPage = LogPageCount Then
@@ -280,7 +306,14 @@ Partial Public Class Ecu
         Dim h(1023) As Byte
         h(0) = &HAA : h(1) = &H55
         h(2) = CByte(logStarts.Count Mod 256)       ' file number
-        h(3) = &H51                                 ' save list 0: RPM, TPS, MAP (what each record holds)
+        For i As Integer = 0 To 11                  ' the save list: the channels each record holds
+            h(3 + i) = SaveList(i)
+        Next
+        h(221) = SaveList(12) : h(222) = SaveList(13) : h(223) = SaveList(14)
+        For i As Integer = 15 To 19
+            h(217 + i) = SaveList(i)
+        Next
+        h(253) = SaveList(20) : h(254) = SaveList(21)
         h(15) = mem("08")(6)                        ' pressure units
         h(16) = mem("08")(5)                        ' temperature units
         Array.Copy(GetBlock("13"), 6, h, 21, 176)   ' analog and frequency names, scales, offsets

@@ -7,11 +7,12 @@
 '  - anySock, bound to 127.0.0.1:54321, gets datagrams from any other sender;
 '  - selfSock, bound to 127.0.0.1:54321 and connected to 127.0.0.1:54321, gets the datagrams that
 '    come from port 54321 itself, i.e. the program's.
-' Linux hands a datagram to the connected socket with that address pair that was connected last.
-' When the program connects its own socket after selfSock, that socket would take its own
-' requests, so Watch looks in /proc/net/udp and opens a fresh selfSock whenever another socket has
-' been connected on the same pair since the last look. The program connects its socket in
-' FindTheEcu right before it sends Hello, so that Hello lands on its own socket; Watch reports the
+' Linux hands a datagram to the connected socket with that address pair that was (re)connected
+' last. When the program connects its own socket after selfSock, that socket takes its own
+' requests (it never reads them, so they stay queued or are dropped there). Watch looks in
+' /proc/net/udp and opens a fresh selfSock whenever another socket on the same pair has taken a
+' datagram since the last look. The program connects its socket in FindTheEcu (again at each Find
+' ECU) right before it sends Hello, so that Hello lands on its own socket; Watch reports the
 ' re-hook and the caller answers that Hello (see Program.Main).
 
 Public Class Link
@@ -21,15 +22,15 @@ Public Class Link
     Private ReadOnly anySock As Socket
     Private selfSock As Socket
     Private ReadOnly pending As New Queue(Of KeyValuePair(Of Byte(), IPEndPoint))
-    Private known As HashSet(Of String)
+    Private mine As String = ""                        ' inode of selfSock
+    Private seen As Dictionary(Of String, Long)         ' paired sockets: inode -> datagrams taken
     Private lastWatch As DateTime = DateTime.MinValue
 
     Public Sub New(ByVal address As IPAddress, ByVal udpPort As Integer)
         ip = address
         port = udpPort
         anySock = Open(False)
-        selfSock = Open(True)
-        known = PairedSockets()
+        Rehook()
     End Sub
 
     Private Function Open(ByVal connectToSelf As Boolean) As Socket
@@ -75,25 +76,31 @@ Public Class Link
         End Try
     End Sub
 
-    ''' <summary>Re-opens selfSock when another socket was connected on our address pair; True then.</summary>
+    ''' <summary>Re-opens selfSock when another socket on our address pair took a datagram; True then.</summary>
     Public Function Watch() As Boolean
         If (DateTime.UtcNow - lastWatch).TotalMilliseconds < 100 Then Return False
         lastWatch = DateTime.UtcNow
-        Dim now As HashSet(Of String) = PairedSockets()
-        For Each inode As String In now
-            If Not known.Contains(inode) Then
-                Rehook()
-                known = PairedSockets()
-                Return True
-            End If
+        Dim now As Dictionary(Of String, Long) = PairedSockets()
+        Dim took As Boolean = False
+        For Each kv As KeyValuePair(Of String, Long) In now
+            Dim before As Long = 0
+            seen.TryGetValue(kv.Key, before)
+            If kv.Key <> mine AndAlso kv.Value > before Then took = True
         Next
-        known = now
-        Return False
+        seen = now
+        If took Then Rehook()
+        Return took
     End Function
 
     Private Sub Rehook()
+        Dim before As Dictionary(Of String, Long) = PairedSockets()
         Dim old As Socket = selfSock
         selfSock = Open(True)
+        seen = PairedSockets()
+        For Each inode As String In seen.Keys
+            If Not before.ContainsKey(inode) Then mine = inode
+        Next
+        If old Is Nothing Then Return
         While old.Available > 0
             Dim sender As IPEndPoint = Nothing
             Dim data As Byte() = ReadFrom(old, sender)
@@ -104,9 +111,10 @@ Public Class Link
         If Program.Verbose Then Program.Log("re-opened the socket for the program's own port")
     End Sub
 
-    ''' <summary>Inodes of the UDP sockets whose local and remote ends are both ip:port.</summary>
-    Private Function PairedSockets() As HashSet(Of String)
-        Dim result As New HashSet(Of String)
+    ''' <summary>The UDP sockets whose local and remote ends are both ip:port: inode -> bytes queued
+    ''' plus datagrams dropped, which grows with each datagram a socket takes and does not read.</summary>
+    Private Function PairedSockets() As Dictionary(Of String, Long)
+        Dim result As New Dictionary(Of String, Long)
         Const table As String = "/proc/net/udp"
         If Not File.Exists(table) Then Return result
         Dim b As Byte() = ip.GetAddressBytes()
@@ -114,7 +122,9 @@ Public Class Link
         Try
             For Each line As String In File.ReadAllLines(table)
                 Dim f As String() = line.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
-                If f.Length > 9 AndAlso f(1) = pair AndAlso f(2) = pair Then result.Add(f(9))
+                If f.Length > 12 AndAlso f(1) = pair AndAlso f(2) = pair Then
+                    result(f(9)) = Convert.ToInt64(f(4).Split(":"c)(1), 16) + CLng(f(f.Length - 1))
+                End If
             Next
         Catch ex As IOException
         End Try

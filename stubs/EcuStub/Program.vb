@@ -32,16 +32,34 @@ Module Program
             i += 1
         End While
 
+        ' One stand-in at a time on this machine: two would take the program's socket pair over from
+        ' each other without end (see Link). The token is a socket on EcuPort - 1 bound without
+        ' ReuseAddress (Mono sets it by default); the system frees it when the process ends. A
+        ' stand-in whose starter has gone ends too, so none is left holding the token.
+        Dim token As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
+        token.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, False)
+        Do
+            Try
+                token.Bind(New IPEndPoint(IPAddress.Loopback, EcuPort - 1))
+                Exit Do
+            Catch ex As SocketException
+                If Not StarterAlive() Then Return 1
+                Threading.Thread.Sleep(200)
+            End Try
+        Loop
+
         Dim ecu As New Ecu()
         Dim udp As New Link(IPAddress.Loopback, EcuPort)
         Log("ECU stand-in listening on 127.0.0.1:" & EcuPort & ", replies to port " & ReplyPort)
 
-        ' Set when the program has connected its own socket after ours: the Hello it sent right after
-        ' went to that socket, so it is answered here unless a Hello still comes in within 50 ms.
+        ' Set when the program's own socket has taken a datagram: it (re)connects that socket right
+        ' before each Hello, so the Hello went there and is answered here unless a Hello still comes
+        ' in within 50 ms.
         Dim helloOwed As Boolean = False
         Dim owedSince As DateTime = DateTime.MinValue
 
         Do
+            If Not StarterAlive() Then Return 0
             Dim sender As IPEndPoint = Nothing
             Dim request As Byte() = udp.Receive(sender, If(helloOwed, 10, 100))
             If udp.Watch() Then
@@ -67,6 +85,20 @@ Module Program
                 If reply IsNot Nothing Then udp.Send(reply, New IPEndPoint(sender.Address, ReplyPort))
             End If
         Loop
+    End Function
+
+    Private ReadOnly starter As String = ParentId()
+
+    ''' <summary>False once the process that started the stand-in has ended (its parent id changed).</summary>
+    Private Function StarterAlive() As Boolean
+        Return ParentId() = starter
+    End Function
+
+    ''' <summary>The parent process id from /proc/self/stat ("pid (name) state ppid ..."), or "" without /proc.</summary>
+    Private Function ParentId() As String
+        If Not File.Exists("/proc/self/stat") Then Return ""
+        Dim stat As String = File.ReadAllText("/proc/self/stat")
+        Return stat.Substring(stat.LastIndexOf(")"c) + 2).Split(" "c)(1)
     End Function
 
     Public Sub Log(ByVal text As String)

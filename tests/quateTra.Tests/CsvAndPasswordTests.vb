@@ -107,7 +107,7 @@ Public Class CsvAndPasswordTests
                      End Sub)
     End Sub
 
-    <Fact(Skip:="Find ECU against the ECU stand-in does not connect reliably yet on this machine's kernel (issue 3)")>
+    <Fact>
     Public Sub PasswordSetThroughTheMenuIsAskedAtTheNextFindEcu()
         Dim f = MainForm()
         UiThread.Run(Sub()

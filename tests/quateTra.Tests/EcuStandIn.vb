@@ -10,17 +10,28 @@ Public Module EcuStandIn
 
     Public Sub Start()
         If stub IsNot Nothing AndAlso Not stub.HasExited Then Return
-        Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "EcuStub.exe")
+        Dim exe = Path.Combine(Path.GetDirectoryName(GetType(EcuStandIn).Assembly.Location), "EcuStub.exe")
         stub = New Process With {.StartInfo = New ProcessStartInfo("mono", """" & exe & """") With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .CreateNoWindow = True}}
         AddHandler stub.OutputDataReceived, Sub(s, e)
                                                 If e.Data IsNot Nothing Then SyncLock Output : Output.Add(e.Data) : End SyncLock
                                             End Sub
+        Dim started = Listening()
         stub.Start()
         stub.BeginOutputReadLine()
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub(s, e) StopIt()
-        Threading.Thread.Sleep(1500)
+        ' It listens once no other stand-in on this machine holds the ports (up to 30 s).
+        Dim until = DateTime.Now.AddSeconds(30)
+        While DateTime.Now < until AndAlso Listening() = started
+            Threading.Thread.Sleep(100)
+        End While
     End Sub
+
+    Private Function Listening() As Integer
+        SyncLock Output
+            Return Output.Where(Function(l) l.Contains("listening")).Count()
+        End SyncLock
+    End Function
 
     Public Sub StopIt()
         If stub IsNot Nothing AndAlso Not stub.HasExited Then stub.Kill()
@@ -34,6 +45,11 @@ Public Module EcuStandIn
         Start()
         Dim online As Boolean
         UiThread.Run(Sub()
+                         ' Other test runs on this machine bind the same ports and the socket bound
+                         ' last gets the datagrams, so the program's sockets open afresh as at start.
+                         frmEthernet.sendingUdpClient.Close()
+                         frmEthernet.receivingUdpClient.Close()
+                         frmEthernet.init()
                          frmGlobal.engineData.otherIpAddress = New Byte() {127, 0, 0, 1}
                          frmGlobal.engineData.otherIpEnable = 1
                          frmGlobal.fixIpAddress()

@@ -1,7 +1,271 @@
 Public Class EcuTests
-    <Fact(Skip:="Find ECU against the ECU stand-in does not connect reliably yet on this machine's kernel (issue 3)")>
+    Implements IDisposable
+
+    ''' <summary>After each test the program goes offline and the stand-in ends, so that no poll runs
+    ''' against it between tests and other test runs on this machine get their turn at the ports.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        UiThread.Run(Sub() frmGlobal.ecuOnline = False)
+        EcuStandIn.StopIt()
+    End Sub
+
+    Private Shared ReadOnly Property Forms As Global.quateTra.My.MyProject.MyForms
+        Get
+            Return Global.quateTra.My.MyProject.Forms
+        End Get
+    End Property
+
+    Private Shared Function AllIn(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllIn(x)))
+    End Function
+
+    ''' <summary>Types fileName into the program's next file dialog and presses its Open or Save.</summary>
+    Private Shared Sub AnswerFileDialog(fileName As String)
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal).ToList()
+                                   Dim box = AllIn(f).OfType(Of ComboBox)().FirstOrDefault(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown)
+                                   Dim b = AllIn(f).OfType(Of Button)().FirstOrDefault(Function(x) {"Open", "Save"}.Contains(x.Text.Replace("&", "")))
+                                   If box IsNot Nothing AndAlso b IsNot Nothing Then
+                                       t.Dispose()
+                                       box.Text = fileName
+                                       b.PerformClick()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+    End Sub
+
+    ''' <summary>Engine > Find ECU against the stand-in; on failure tells what the program showed.</summary>
+    Private Shared Sub Online()
+        UiThread.Run(Sub() UiThread.Messages.Clear())
+        Assert.True(EcuStandIn.Connect(), String.Join(" | ", UiThread.Messages))
+    End Sub
+
+    Private Shared Function Shown(text As String) As Boolean
+        Return UiThread.Messages.Any(Function(m) m.Contains(text))
+    End Function
+
+    Private Shared Function StandInSaid(text As String) As Integer
+        SyncLock EcuStandIn.Output
+            Return EcuStandIn.Output.Where(Function(l) l.Contains(text)).Count()
+        End SyncLock
+    End Function
+
+    <Fact>
     Public Sub FindEcuLoadsAllDataFromTheStandIn()
-        Assert.True(EcuStandIn.Connect())
+        Online()
         Assert.DoesNotContain(UiThread.Messages, Function(m) m.Contains("Load Fail"))
+    End Sub
+
+    <Fact>
+    Public Sub QuickFindEcuLoadsAllData()
+        Dim f = MainForm()
+        Online()
+        UiThread.Run(Sub()
+                         UiThread.Messages.Clear()
+                         f.menuFindEcuQuick.PerformClick()
+                         Assert.True(frmGlobal.ecuOnline)
+                         Assert.True(Shown("ECU Found!"))
+                         Assert.False(Shown("Load Fail"))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LivePollFillsRealTimeDataAndTheStatusBar()
+        Dim f = MainForm()
+        Online()
+        UiThread.Run(Sub()
+                         frmGlobal.realTimeData.water.cal = -999
+                         f.StatusBarLabel1.Text = ""
+                         UiThread.Pump(1000)
+                         Assert.True(frmGlobal.realTimeData.water.cal > 0)
+                         Assert.Equal(1, frmGlobal.realTimeData.systemStatus1 And 1)
+                         Assert.Contains("Online", f.StatusBarLabel1.Text)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ChangedFuelCellIsWrittenAndReadsBackAfterFindEcu()
+        Dim f = MainForm()
+        Online()
+        Dim before, written As Byte
+        UiThread.Run(Sub()
+                         f.MenuFuel.PerformClick()
+                         Dim g = f.frmFuelGrid.Grid
+                         before = frmGlobal.arrayData.fuel.raw(3, 5)
+                         g.CurrentCell = g(3, 5)
+                         g.BeginEdit(True)
+                         g.EditingControl.Text = (frmGlobal.arrayData.fuel.cal(3, 5) + 1).ToString()
+                         g.EndEdit()
+                         written = frmGlobal.arrayData.fuel.raw(3, 5)
+                         frmGlobal.arrayData.fuel.raw(3, 5) = before
+                     End Sub)
+        Assert.NotEqual(before, written)
+        Online()
+        Assert.Equal(written, frmGlobal.arrayData.fuel.raw(3, 5))
+    End Sub
+
+    <Fact>
+    Public Sub UserArraysReadBackAsWritten()
+        Online()
+        UiThread.Run(Sub()
+                         frmGlobal.engineData.user(0).typeArray(2) = 321
+                         frmGlobal.engineData.user(0).channelArray(2) = 7
+                         Assert.True(frmEthernet.WriteUserArrays(0))
+                     End Sub)
+        Online()
+        Assert.Equal(321S, frmGlobal.engineData.user(0).typeArray(2))
+        Assert.Equal(7S, frmGlobal.engineData.user(0).channelArray(2))
+    End Sub
+
+    <Fact>
+    Public Sub SaveSettingsToEcuReportsSuccess()
+        Dim f = MainForm()
+        Online()
+        UiThread.Run(Sub()
+                         UiThread.Messages.Clear()
+                         f.MenuSaveEcuData.PerformClick()
+                         Assert.True(Shown("Save Success"))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ReBootEcuReconnects()
+        Dim f = MainForm()
+        Online()
+        UiThread.Run(Sub()
+                         frmEthernet.ReadEventCounters()
+                         Dim powerOns = frmGlobal.engineData.powerOnCounter
+                         UiThread.Messages.Clear()
+                         UiThread.Answer = "Yes"
+                         ' The reboot is confirmed with Yes; the Find ECU that follows is answered Direct.
+                         Dim t As New Timer With {.Interval = 10}
+                         AddHandler t.Tick, Sub()
+                                                If Shown("ReBoot ECU?") Then UiThread.Answer = "Direct" : t.Dispose()
+                                            End Sub
+                         t.Start()
+                         f.menuReBoot.PerformClick()
+                         UiThread.Answer = "No"
+                         Assert.True(frmGlobal.ecuOnline)
+                         Assert.False(Shown("Load Fail"))
+                         frmEthernet.ReadEventCounters()
+                         Assert.Equal(powerOns + 1, CInt(frmGlobal.engineData.powerOnCounter))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SystemStatusResetsTheCounters()
+        Dim f = MainForm()
+        Online()
+        UiThread.Run(Sub()
+                         f.MenuStatus.PerformClick()
+                         Assert.True(Forms.frmStatus.Visible)
+                         Forms.frmStatus.Button1.PerformClick()
+                     End Sub)
+        Assert.True(StandInSaid("counters reset (flag 0)") > 0)
+        Assert.True(StandInSaid("counters reset (flag 1)") > 0)
+    End Sub
+
+    <Fact>
+    Public Sub DataLoggerDownloadWritesACsv()
+        Dim f = MainForm()
+        Online()
+        Dim csv = Path.Combine(Path.GetTempPath(), "ecutests-" & Guid.NewGuid().ToString("N"))
+        UiThread.Run(Sub()
+                         f.menuDataAcq.PerformClick()
+                         UiThread.Pump(700)
+                         ' Channels RPM, TPS and MAP, picked as a user does; the change erases the log.
+                         Dim t As New Timer With {.Interval = 50}
+                         AddHandler t.Tick, Sub()
+                                                Dim d = Application.OpenForms.OfType(Of frmDataAcquisitionChannel)().FirstOrDefault(Function(x) x.Visible)
+                                                If d Is Nothing Then Return
+                                                t.Dispose()
+                                                For i = 0 To d.channelList.Items.Count - 1
+                                                    d.channelList.SetItemChecked(i, i = 0 OrElse i = 4 OrElse i = 6)
+                                                Next
+                                                d.doneButton.PerformClick()
+                                            End Sub
+                         t.Start()
+                         Forms.frmDataAcquisition.ChannelButton.PerformClick()
+                         UiThread.Pump(300)
+                         Forms.frmDataAcquisition.StartButton.PerformClick()
+                         UiThread.Pump(1500)
+                         Forms.frmDataAcquisition.StartButton.PerformClick()
+                         UiThread.Pump(1200)
+                         UiThread.Messages.Clear()
+                         AnswerFileDialog(csv & ".csv")
+                         AllIn(Forms.frmDataAcquisition).OfType(Of Button)().First(Function(b) b.Text = "Get File").PerformClick()
+                         Assert.True(Shown("File Transfer Success!"))
+                     End Sub)
+        Dim lines = File.ReadAllLines(csv & "_001.csv")
+        File.Delete(csv & "_001.csv")
+        Assert.StartsWith("Time (sec),RPM,TPS (%),MAP", lines(0))
+        Assert.True(lines.Length > 30)
+    End Sub
+
+    <Fact>
+    Public Sub TriggerCaptureDrawsAndSaves()
+        Dim f = MainForm()
+        Online()
+        Dim diag = Path.Combine(Path.GetTempPath(), "ecutests-" & Guid.NewGuid().ToString("N") & ".peDiag")
+        UiThread.Run(Sub()
+                         f.MenuTriggerDiagnostics.PerformClick()
+                         Array.Clear(frmGlobal.triggerDiagnosticsArrayCrank, 0, frmGlobal.triggerDiagnosticsArrayCrank.Length)
+                         UiThread.Messages.Clear()
+                         Forms.frmTriggerDiagnostics.menuGet.PerformClick()
+                         Assert.False(Shown("Data Error"))
+                         Assert.Contains(CByte(1), frmGlobal.triggerDiagnosticsArrayCrank)
+                         AnswerFileDialog(diag)
+                         Forms.frmTriggerDiagnostics.menuSaveData.PerformClick()
+                     End Sub)
+        Dim bytes = File.ReadAllBytes(diag)
+        File.Delete(diag)
+        Assert.Equal(New Byte() {80, 69, 3, 26}, bytes.Take(4).ToArray())
+        Assert.True(bytes.Length >= 40000)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateFirmwareSendsTheRecordsOfAPeb()
+        Dim f = MainForm()
+        Online()
+        ' A .peb: "PE " and the single-processor marks V3 at 31 and NA at 70 in a 100-byte head, then
+        ' records of address, length in words and record length (little-endian), and a closing record
+        ' of address 0 followed by 6 spare bytes.
+        Dim peb As New List(Of Byte)(New Byte(99) {})
+        peb(0) = 80 : peb(1) = 69 : peb(2) = 32 : peb(31) = 86 : peb(32) = 51 : peb(70) = 78 : peb(71) = 65
+        For r = 1 To 2
+            peb.AddRange({0, CByte(16 * r), 4, 0, 8, 0, 1, 2, 3, 4, 5, 6, 7, 8})
+        Next
+        peb.AddRange(New Byte(11) {})
+        Dim file = Path.Combine(Path.GetTempPath(), "ecutests-" & Guid.NewGuid().ToString("N") & ".peb")
+        IO.File.WriteAllBytes(file, peb.ToArray())
+        Dim records = StandInSaid("firmware record")
+        UiThread.Run(Sub()
+                         UiThread.Answer = "Yes"
+                         Dim t As New Timer With {.Interval = 50}
+                         AddHandler t.Tick, Sub()
+                                                If Not Forms.frmLoad.Visible Then Return
+                                                t.Dispose()
+                                                Forms.frmLoad.FileTextBox.Text = file
+                                                Forms.frmLoad.Button1.PerformClick()
+                                                Forms.frmLoad.Close()
+                                            End Sub
+                         t.Start()
+                         f.UpdateFirmware.PerformClick()
+                         UiThread.Answer = "No"
+                     End Sub)
+        IO.File.Delete(file)
+        Assert.Equal(records + 2, StandInSaid("firmware record"))
+    End Sub
+
+    <Fact>
+    Public Sub StopEngineStopsTheEngine()
+        Dim f = MainForm()
+        Online()
+        UiThread.Run(Sub()
+                         f.MenuStopEngine.PerformClick()
+                         UiThread.Pump(400)
+                         Assert.Equal(0, frmGlobal.realTimeData.rpm.cal)
+                     End Sub)
     End Sub
 End Class

@@ -152,4 +152,42 @@ Public Class EditorsATests
                          Forms.frmChargeTime.Close()
                      End Sub)
     End Sub
+
+    <Fact>
+    Public Sub EditsReachTheStandInAndReadBackAfterFindEcu()
+        Dim f = MainForm()
+        Try
+            Assert.True(EcuStandIn.Connect())
+            Dim rpm = 0US
+            UiThread.Run(Sub()
+                             rpm = CUShort(frmGlobal.arrayData.rpmArray(1) + 50)
+                             f.BeginInvoke(New Action(Sub() f.MenuSetupTables.PerformClick()))
+                         End Sub)
+            Dim shown = False
+            For i = 1 To 50
+                UiThread.Run(Sub() shown = Forms.frmTables.Visible)
+                If shown Then Exit For
+                Thread.Sleep(100)
+            Next
+            UiThread.Run(Sub()
+                             EditCell(Grids(Forms.frmTables)(1), 1, 0, rpm.ToString())
+                             Forms.frmTables.Close()
+                             f.MenuAWBcomp.PerformClick()
+                             EditCell(Grids(Forms.frmComp)(0), 2, 0, "1.3")
+                             Forms.frmComp.Close()
+                             f.menuChargeTime.PerformClick()
+                             EditCell(Grids(Forms.frmChargeTime)(0), 2, 2, "4.5")
+                             Forms.frmChargeTime.Close()
+                         End Sub)
+            Assert.True(EcuStandIn.Connect())
+            UiThread.Run(Sub()
+                             Assert.Equal(rpm, frmGlobal.arrayData.rpmArray(1))
+                             Assert.Equal(130US, frmGlobal.engineData.batteryFuelCompArray(2))
+                             Assert.Equal(90, CInt(frmGlobal.engineData.chargeTimeValueArray(2, 2)))
+                         End Sub)
+        Finally
+            UiThread.Run(Sub() frmGlobal.ecuOnline = False)
+            EcuStandIn.StopIt()
+        End Try
+    End Sub
 End Class

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The accel/decel, idle air control and model setup editors, opened as their menus open them and
-''' edited through their own controls; offline, and one accel edit online against the stand-in.
+''' edited through their own controls; offline, and online against the stand-in.
 ''' </summary>
 Public Class EditorsBTests
 
@@ -66,18 +66,26 @@ Public Class EditorsBTests
                      End Sub)
     End Sub
 
-    <Fact(Skip:="Find ECU against the ECU stand-in does not connect reliably yet on this machine's kernel (issue 3)")>
-    Public Sub AccelEditReachesTheStandInWhenOnline()
+    <Fact>
+    Public Sub EditsReachTheStandInAndReadBackAfterFindEcu()
         Dim f = MainForm()
         Try
             Assert.True(EcuStandIn.Connect())
             UiThread.Run(Sub()
                              f.OpenAccel()
                              EditCell(Find(Of simpleGrid)(Global.quateTra.My.MyProject.Forms.frmAccel, 0), 3, 1, "130")
-                             ' Read back what the stand-in keeps of the block it was sent.
-                             frmGlobal.engineData.accelBaseArray(3) = 0
-                             Assert.True(frmEthernet.ReadAccel())
+                             LeaveBox(Find(Of MyTextBox)(OpenIac(f), 9), "2600")
+                             frmGlobal.engineData.modelConfig = frmGlobal.MODEL_CONFIG_YFZ450
+                             frmGlobal.engineData.modelSpecificSetup = 0
+                             f.OpenYfz()
+                             FindText(Global.quateTra.My.MyProject.Forms.frmYfz, "Starter").Checked = True
+                         End Sub)
+            Assert.True(EcuStandIn.Connect())
+            UiThread.Run(Sub()
                              Assert.Equal(CShort(1300), frmGlobal.engineData.accelBaseArray(3))
+                             Assert.Equal(CShort(2600), frmGlobal.engineData.iacMaxRpm)
+                             Assert.Equal(frmGlobal.MODEL_CONFIG_YFZ450, CInt(frmGlobal.engineData.modelConfig))
+                             Assert.Equal(frmGlobal.MODEL_SPECIFIC_SETUP_STARTER, CInt(frmGlobal.engineData.modelSpecificSetup))
                          End Sub)
         Finally
             UiThread.Run(Sub() frmGlobal.ecuOnline = False)
@@ -85,11 +93,8 @@ Public Class EditorsBTests
         End Try
     End Sub
 
-    ''' <summary>Opens Idle Air Control as its menu does. After Find ECU against the stand-in (as other
-    ''' tests do) the disable channel holds 50: the stand-in answers the idle read in the layout of the
-    ''' write, which ReadIdle does not follow. It is set back in range first.</summary>
+    ''' <summary>Opens Idle Air Control as its menu does.</summary>
     Private Function OpenIac(f As frmMain) As Form
-        frmGlobal.engineData.iacDisableChannel = 0
         f.OpenIac()
         Return Global.quateTra.My.MyProject.Forms.frmIac
     End Function

@@ -90,4 +90,28 @@ Public Class EditorsCTests
                      End Sub)
     End Sub
 
+    <Fact>
+    Public Sub EditsReachTheStandInAndReadBackAfterFindEcu()
+        Dim f = MainForm()
+        Try
+            Assert.True(EcuStandIn.Connect())
+            UiThread.Run(Sub()
+                             f.MenuDigitalInputs.PerformClick()
+                             Find(Of MyComboBox)(Forms.frmDigitalInput, 3).SelectedIndex = frmGlobal.DIGITAL_INPUT_TYPE_FIXED_ADVANCE
+                             f.menuCanBus.PerformClick()
+                             Find(Of MyComboBox)(Forms.frmCanBus, 2).SelectedIndex = 4
+                             f.OpenDataExpander()
+                             Enter(Find(Of MyStringBox)(Forms.frmDataExpander, 5), "Boost")
+                         End Sub)
+            Assert.True(EcuStandIn.Connect())
+            UiThread.Run(Sub()
+                             Assert.Equal(frmGlobal.DIGITAL_INPUT_TYPE_FIXED_ADVANCE, CInt(frmGlobal.engineData.digitalInputType(3)))
+                             Assert.Equal(4, CInt(frmGlobal.engineData.canBusChannelList(2)))
+                             Assert.Equal("Boost", Trim(frmGlobal.dataExpander(5).nameString))
+                         End Sub)
+        Finally
+            UiThread.Run(Sub() frmGlobal.ecuOnline = False)
+            EcuStandIn.StopIt()
+        End Try
+    End Sub
 End Class
