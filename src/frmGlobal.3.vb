@@ -801,7 +801,7 @@ Partial Module frmGlobal
         engineData.iacFiveWireUserOtherPortsFlag = 0
         engineData.iacAdaptiveEnable = 0
         engineData.iacAdaptiveMinTemp = TemperatureToEcuUnits(180.0!)
-        engineData.iacAdaptiveMinTemp = TemperatureToEcuUnits(200.0!)
+        engineData.iacAdaptiveMaxTemp = TemperatureToEcuUnits(200.0!)
 
         engineData.iacAdaptivePosition = 20
 

@@ -25,4 +25,13 @@ Public Class StartTests
                          f.frmCompArray(0).Visible = False
                      End Sub)
     End Sub
+
+    <Fact>
+    Public Sub StartValuesGiveTheAdaptiveIdleATemperatureRange()
+        UiThread.Run(Sub()
+                         frmGlobal.InitData()
+                         Assert.Equal(frmGlobal.TemperatureToEcuUnits(180.0!), frmGlobal.engineData.iacAdaptiveMinTemp)
+                         Assert.Equal(frmGlobal.TemperatureToEcuUnits(200.0!), frmGlobal.engineData.iacAdaptiveMaxTemp)
+                     End Sub)
+    End Sub
 End Class
