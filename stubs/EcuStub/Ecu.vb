@@ -295,6 +295,8 @@ Partial Public Class Ecu
         m("XA") = extra
         Dim b8(699) As Byte, b9(699) As Byte
         b8(20) = 1                                    ' openTimeRangeType
+        b8(11) = 2 : b8(12) = 1 : b8(13) = 2 : b8(14) = 2 ' MAP (1 bar), TPS, air and coolant sensors fitted
+        b8(43) = 1 : b8(50) = 1                       ' fuel and ignition enabled
         PutWord(b8, 464, 1470) : PutWord(b8, 466, 1470) ' stoich ratios * 100
         For i As Integer = 0 To LoadPoints - 1
             PutWord(b9, 65 + i * 2, i * 40)           ' load axis, tenths of a percent
@@ -302,6 +304,7 @@ Partial Public Class Ecu
         For i As Integer = 0 To RpmPoints - 1
             PutWord(b9, 117 + i * 2, 500 + i * 500)   ' rpm axis
         Next
+        PutWord(b9, 430, 1000) : PutWord(b9, 432, -200) ' ignition angle limits, tenths of a degree
         m("08") = b8 : m("09") = b9
         Return m
     End Function
