@@ -338,9 +338,11 @@ Partial Public Class Ecu
                 If (cycle - cyl * 144 + 576) Mod 576 < 20 Then injectors = injectors Or (1 << cyl)
                 If (cycle - cyl * 144 - 100 + 1152) Mod 576 < 6 Then coils = coils Or (1 << cyl)
             Next
-            trigger(k) = CByte(If(tooth <> 35 AndAlso i Mod 8 < 4, 1, 0))
-            trigger(k + 1) = CByte(If(cycle < 8, 1, 0))
+            Dim toothHigh As Boolean = tooth <> 35 AndAlso i Mod 8 < 4
+            trigger(k) = CByte(If(toothHigh, 200, 20))  ' crank and cam sensors, analog counts
+            trigger(k + 1) = CByte(If(cycle < 8, 200, 20))
             trigger(k + 2) = CByte(injectors)
+            trigger(k + 3) = CByte(If(toothHigh, 4, 0) Or If(cycle < 8, 1, 0)) ' status: trigger, sync
             trigger(k + 4) = CByte(coils)
             trigger(k + 5) = CByte(tooth)
             PutWord(trigger, k + 6, rpm)

@@ -214,7 +214,7 @@ Public Class EcuTests
                          UiThread.Messages.Clear()
                          Forms.frmTriggerDiagnostics.menuGet.PerformClick()
                          Assert.False(Shown("Data Error"))
-                         Assert.Contains(CByte(1), frmGlobal.triggerDiagnosticsArrayCrank)
+                         Assert.Contains(CByte(200), frmGlobal.triggerDiagnosticsArrayCrank)
                          AnswerFileDialog(diag)
                          Forms.frmTriggerDiagnostics.menuSaveData.PerformClick()
                      End Sub)
