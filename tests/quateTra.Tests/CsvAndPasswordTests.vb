@@ -1,25 +1,4 @@
 Public Class CsvAndPasswordTests
-    Private Shared Function AllIn(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllIn(x)))
-    End Function
-
-    ''' <summary>Types fileName into the program's next file dialog and presses its Open or Save.</summary>
-    Private Shared Sub AnswerFileDialog(fileName As String)
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal).ToList()
-                                   Dim box = AllIn(f).OfType(Of ComboBox)().FirstOrDefault(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown)
-                                   Dim b = AllIn(f).OfType(Of Button)().FirstOrDefault(Function(x) {"Open", "Save"}.Contains(x.Text.Replace("&", "")))
-                                   If box IsNot Nothing AndAlso b IsNot Nothing Then
-                                       t.Dispose()
-                                       box.Text = fileName
-                                       b.PerformClick()
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-    End Sub
-
     ''' <summary>Types into the next frmGetPassword dialogs as a user does: the text in the box, then
     ''' the focus on to OK; the next one is readied when the dialog before it is disposed.</summary>
     Private Shared Sub TypePassword(ParamArray typed() As String)

@@ -33,6 +33,12 @@ Public Module EcuStandIn
         End SyncLock
     End Function
 
+    ''' <summary>The program goes offline and the stand-in ends.</summary>
+    Public Sub Disconnect()
+        UiThread.Run(Sub() frmGlobal.ecuOnline = False)
+        StopIt()
+    End Sub
+
     Public Sub StopIt()
         If stub IsNot Nothing AndAlso Not stub.HasExited Then stub.Kill()
         stub = Nothing

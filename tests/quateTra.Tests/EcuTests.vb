@@ -4,8 +4,7 @@ Public Class EcuTests
     ''' <summary>After each test the program goes offline and the stand-in ends, so that no poll runs
     ''' against it between tests and other test runs on this machine get their turn at the ports.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        UiThread.Run(Sub() frmGlobal.ecuOnline = False)
-        EcuStandIn.StopIt()
+        EcuStandIn.Disconnect()
     End Sub
 
     Private Shared ReadOnly Property Forms As Global.quateTra.My.MyProject.MyForms
@@ -13,27 +12,6 @@ Public Class EcuTests
             Return Global.quateTra.My.MyProject.Forms
         End Get
     End Property
-
-    Private Shared Function AllIn(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllIn(x)))
-    End Function
-
-    ''' <summary>Types fileName into the program's next file dialog and presses its Open or Save.</summary>
-    Private Shared Sub AnswerFileDialog(fileName As String)
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal).ToList()
-                                   Dim box = AllIn(f).OfType(Of ComboBox)().FirstOrDefault(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown)
-                                   Dim b = AllIn(f).OfType(Of Button)().FirstOrDefault(Function(x) {"Open", "Save"}.Contains(x.Text.Replace("&", "")))
-                                   If box IsNot Nothing AndAlso b IsNot Nothing Then
-                                       t.Dispose()
-                                       box.Text = fileName
-                                       b.PerformClick()
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-    End Sub
 
     ''' <summary>Engine > Find ECU against the stand-in; on failure tells what the program showed.</summary>
     Private Shared Sub Online()

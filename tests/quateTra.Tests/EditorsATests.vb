@@ -32,6 +32,18 @@ Public Class EditorsATests
         grid.EndEdit()
     End Sub
 
+    ''' <summary>Setup Tables as its menu opens it: modally, so from the message loop, and worked on
+    ''' while it waits.</summary>
+    Private Shared Sub OpenSetupTables(f As frmMain)
+        UiThread.Run(Sub() f.BeginInvoke(New Action(Sub() f.MenuSetupTables.PerformClick())))
+        Dim shown = False
+        For i = 1 To 50
+            UiThread.Run(Sub() shown = Forms.frmTables.Visible)
+            If shown Then Exit For
+            Thread.Sleep(100)
+        Next
+    End Sub
+
     <Fact>
     Public Sub BatteryCompensationEditIsKept()
         Dim f = MainForm()
@@ -73,18 +85,8 @@ Public Class EditorsATests
     Public Sub SetupTablesRpmEditIsKeptAndRelabelsTheTables()
         Dim f = MainForm()
         Dim saved = 0US
-        ' The menu shows the window modally, so it is opened from the message loop and worked on
-        ' while it waits.
-        UiThread.Run(Sub()
-                         saved = frmGlobal.arrayData.rpmArray(2)
-                         f.BeginInvoke(New Action(Sub() f.MenuSetupTables.PerformClick()))
-                     End Sub)
-        Dim shown = False
-        For i = 1 To 50
-            UiThread.Run(Sub() shown = Forms.frmTables.Visible)
-            If shown Then Exit For
-            Thread.Sleep(100)
-        Next
+        UiThread.Run(Sub() saved = frmGlobal.arrayData.rpmArray(2))
+        OpenSetupTables(f)
         UiThread.Run(Sub()
                          Assert.True(Forms.frmTables.Modal)
                          EditCell(Grids(Forms.frmTables)(1), 2, 0, "700")
@@ -159,16 +161,8 @@ Public Class EditorsATests
         Try
             Assert.True(EcuStandIn.Connect())
             Dim rpm = 0US
-            UiThread.Run(Sub()
-                             rpm = CUShort(frmGlobal.arrayData.rpmArray(1) + 50)
-                             f.BeginInvoke(New Action(Sub() f.MenuSetupTables.PerformClick()))
-                         End Sub)
-            Dim shown = False
-            For i = 1 To 50
-                UiThread.Run(Sub() shown = Forms.frmTables.Visible)
-                If shown Then Exit For
-                Thread.Sleep(100)
-            Next
+            UiThread.Run(Sub() rpm = CUShort(frmGlobal.arrayData.rpmArray(1) + 50))
+            OpenSetupTables(f)
             UiThread.Run(Sub()
                              EditCell(Grids(Forms.frmTables)(1), 1, 0, rpm.ToString())
                              Forms.frmTables.Close()
@@ -186,8 +180,7 @@ Public Class EditorsATests
                              Assert.Equal(90, CInt(frmGlobal.engineData.chargeTimeValueArray(2, 2)))
                          End Sub)
         Finally
-            UiThread.Run(Sub() frmGlobal.ecuOnline = False)
-            EcuStandIn.StopIt()
+            EcuStandIn.Disconnect()
         End Try
     End Sub
 End Class

@@ -88,8 +88,7 @@ Public Class EditorsBTests
                              Assert.Equal(frmGlobal.MODEL_SPECIFIC_SETUP_STARTER, CInt(frmGlobal.engineData.modelSpecificSetup))
                          End Sub)
         Finally
-            UiThread.Run(Sub() frmGlobal.ecuOnline = False)
-            EcuStandIn.StopIt()
+            EcuStandIn.Disconnect()
         End Try
     End Sub
 

@@ -110,8 +110,7 @@ Public Class EditorsCTests
                              Assert.Equal("Boost", Trim(frmGlobal.dataExpander(5).nameString))
                          End Sub)
         Finally
-            UiThread.Run(Sub() frmGlobal.ecuOnline = False)
-            EcuStandIn.StopIt()
+            EcuStandIn.Disconnect()
         End Try
     End Sub
 End Class

@@ -1,8 +1,4 @@
 Public Class JoinsTests
-    Private Shared Function AllIn(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllIn(x)))
-    End Function
-
     ''' <summary>
     ''' MainForm, once its Load has run to its last line (hiding the Debug menu): a test started
     ''' while another one's start waits in a modal question would otherwise see a half-loaded form.
@@ -20,17 +16,8 @@ Public Class JoinsTests
 
     ''' <summary>Clicks the menu item and answers its file dialog with fileName.</summary>
     Private Shared Sub ClickWithFile(item As ToolStripMenuItem, fileName As String)
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               Dim b = Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal).SelectMany(Function(x) AllIn(x)).OfType(Of Button)().FirstOrDefault(Function(x) {"Open", "Save"}.Contains(x.Text.Replace("&", "")))
-                               If b IsNot Nothing Then
-                                   AllIn(b.FindForm()).OfType(Of ComboBox)().First(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
-                                   b.PerformClick()
-                               End If
-                           End Sub
-        t.Start()
+        AnswerFileDialog(fileName)
         item.PerformClick()
-        t.Dispose()
     End Sub
 
     ''' <summary>File > Save, then File > Open of that file; ofLayout rewrites it as that older layout first.</summary>

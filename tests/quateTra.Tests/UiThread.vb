@@ -105,4 +105,26 @@ Public Module UiThread
             End Sub)
         Return f
     End Function
+
+    ''' <summary>The control and all the controls inside it, at any depth.</summary>
+    Public Function AllIn(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllIn(x)))
+    End Function
+
+    ''' <summary>Types fileName into the program's next file dialog and presses its Open or Save.</summary>
+    Public Sub AnswerFileDialog(fileName As String)
+        Dim t As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal).ToList()
+                                   Dim box = AllIn(f).OfType(Of ComboBox)().FirstOrDefault(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown)
+                                   Dim b = AllIn(f).OfType(Of Button)().FirstOrDefault(Function(x) {"Open", "Save"}.Contains(x.Text.Replace("&", "")))
+                                   If box IsNot Nothing AndAlso b IsNot Nothing Then
+                                       t.Dispose()
+                                       box.Text = fileName
+                                       b.PerformClick()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+    End Sub
 End Module
