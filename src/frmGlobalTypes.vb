@@ -680,7 +680,8 @@
         Public loadFormat As String
     End Structure
     Public Structure RealTimeDataType
-        Public Structure rpmStruct
+        ''' <summary>One live value: calibrated and raw, how it is shown, and the grid cells that show it.</summary>
+        Public Structure channelStruct
             Public Structure cellStruct
                 Public rowLabel As Integer
                 Public colLabel As Integer
@@ -688,245 +689,20 @@
                 Public colData As Integer
             End Structure
             Public cal As Single
+            Public raw As Single
+            Public format As String
+            Public unit As String
+            Public label As String
             Public numBytes As Integer
-            Public unit As String
-            Public label As String
-            Public format As String
-            Public raw As Single
-            Public cell As cellStruct
-        End Structure
-        Public Structure tpsStruct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public cal As Single
-            Public format As String
-            Public unit As String
-            Public raw As Single
-            Public numBytes As Integer
-            Public label As String
-            Public cell As cellStruct
-        End Structure
-        Public Structure batteryStruct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public cal As Single
-            Public format As String
-            Public unit As String
-            Public raw As Single
-            Public label As String
-            Public cell As cellStruct
-        End Structure
-        Public Structure waterStruct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public cal As Single
-            Public format As String
-            Public unit As String
-            Public raw As Single
-            Public numBytes As Integer
-            Public label As String
-            Public cell As cellStruct
-        End Structure
-        Public Structure mapStruct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public format As String
-            Public unit As String
-            Public cal As Single
-            Public raw As Single
-            Public numBytes As Integer
-            Public label As String
-            Public cell As cellStruct
-        End Structure
-        Public Structure barometerStruct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public cal As Single
-            Public format As String
-            Public unit As String
-            Public raw As Single
-            Public numBytes As Integer
-            Public label As String
-            Public cell As cellStruct
-        End Structure
-        Public Structure fuelStruct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public cal As Single
-            Public format As String
-            Public unit As String
-            Public numBytes As Integer
-            Public label As String
-            Public raw As Single
-            Public cell As cellStruct
-        End Structure
-        Public Structure ignitionStruct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public cal As Single
-            Public format As String
-            Public unit As String
-            Public numBytes As Integer
-            Public label As String
-            Public raw As Single
-            Public cell As cellStruct
-        End Structure
-        Public Structure systemTemperatureStruct
-            Public raw As Single
-            Public cal As Single
-        End Structure
-        Public Structure digitalOutputCurrentStruct
-            Public cal As Single
-            Public raw As Single
-        End Structure
-        Public Structure userAnalogStruct
-            Public userValue As Single
-            Public cal As Single
-            Public raw As Single
             Public userRaw As Short
-        End Structure
-        Public Structure user1TempStruct
-            Public cal As Single
-        End Structure
-        Public Structure user2TempStruct
-            Public cal As Single
-        End Structure
-        Public Structure digitalInputFrequencyStruct
             Public userValue As Single
-            Public cal As Single
-        End Structure
-        Public Structure airStruct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public unit As String
-            Public cal As Single
-            Public format As String
-            Public raw As Single
-            Public numBytes As Integer
-            Public label As String
             Public cell As cellStruct
         End Structure
-        Public Structure lambda1Struct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public cal As Single
-            Public format As String
-            Public unit As String
-            Public raw As Single
-            Public label As String
-            Public cell As cellStruct
-        End Structure
-        Public Structure lambda2Struct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public cal As Single
-            Public format As String
-            Public unit As String
-            Public raw As Single
-            Public label As String
-            Public cell As cellStruct
-        End Structure
-        Public Structure lambdaControlDesiredLambdaStruct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public cal As Single
-            Public unit As String
-            Public label As String
-            Public format As String
-            Public cell As cellStruct
-        End Structure
-        Public Structure mafStruct
-            Public cal As Single
-        End Structure
-        Public Structure dutyStruct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public cal As Single
-            Public format As String
-            Public unit As String
-            Public numBytes As Integer
-            Public label As String
-            Public raw As Single
-            Public cell As cellStruct
-        End Structure
-        Public Structure mafLoadStruct
-            Public cal As Single
-            Public format As String
-            Public unit As String
-            Public numBytes As Integer
-            Public label As String
-            Public raw As Single
-        End Structure
-        Public Structure extraStruct
-            Public Structure cellStruct
-                Public rowLabel As Integer
-                Public colLabel As Integer
-                Public rowData As Integer
-                Public colData As Integer
-            End Structure
-            Public unit As String
-            Public label As String
-            Public format As String
-            Public cal As Single
-            Public cell As cellStruct
-        End Structure
-        Public Structure systemBusVoltageStruct
-            Public cal As Single
-            Public raw As Single
-        End Structure
-        Public rpm As rpmStruct
-        Public tps As tpsStruct
-        Public battery As batteryStruct
+        Public rpm As channelStruct
+        Public tps As channelStruct
+        Public battery As channelStruct
         Public uavCylinderTemp1 As Single
-        Public water As waterStruct
+        Public water As channelStruct
         Public uavCylinderTemp2 As Single
         Public uavExhaustTemp1 As Single
         Public uavExhaustTemp2 As Single
@@ -934,8 +710,8 @@
         Public uavFuelConsumption As Single
         Public uavFuelCorrectionFactor As Single
         Public uavMapUnits As Single
-        Public map As mapStruct
-        Public barometer As barometerStruct
+        Public map As channelStruct
+        Public barometer As channelStruct
         Public tcDrivenWheelSpeed() As Single
         Public tcNonDrivenWheelSpeed() As Single
         Public tcIgnitionCutPercent As Byte
@@ -943,9 +719,9 @@
         Public tcDesiredValue As Single
         Public tcSlipPercent As Single
         Public tcState As Byte
-        Public fuel As fuelStruct
+        Public fuel As channelStruct
         Public fuelAngle As Single
-        Public ignition As ignitionStruct
+        Public ignition As channelStruct
         Public chargeTime As Integer
         Public numberOfCoils As Byte
         Public numberOfInjectors As Byte
@@ -957,8 +733,8 @@
         Public p2CoilStatus As Byte
         Public sensorHighStatus As Byte
         Public sensorLowStatus As Byte
-        Public systemTemperature As systemTemperatureStruct
-        Public digitalOutputCurrent As digitalOutputCurrentStruct
+        Public systemTemperature As channelStruct
+        Public digitalOutputCurrent As channelStruct
         Public stackSpace As Integer
         Public startingCompState As Byte
         Public startingCompTemp As Short
@@ -971,7 +747,7 @@
         Public p2CrankStatus As Byte
         Public crankErrorCount As Byte
         Public pulse2SyncFlag As Byte
-        Public userAnalog() As userAnalogStruct
+        Public userAnalog() As channelStruct
         Public slSpeed As Integer
         Public slState As Byte
         Public lookupLoad1Fuel As Byte
@@ -982,15 +758,15 @@
         Public lookupLoad2 As Byte
         Public lookupRpm1 As Byte
         Public lookupRpm2 As Byte
-        Public user1Temp As user1TempStruct
-        Public user2Temp As user2TempStruct
-        Public digitalInputFrequency() As digitalInputFrequencyStruct
-        Public air As airStruct
+        Public user1Temp As channelStruct
+        Public user2Temp As channelStruct
+        Public digitalInputFrequency() As channelStruct
+        Public air As channelStruct
         Public timeCounter As Integer
         Public iacPosition As Integer
         Public digitalInput() As Byte
-        Public lambda1 As lambda1Struct
-        Public lambda2 As lambda2Struct
+        Public lambda1 As channelStruct
+        Public lambda2 As channelStruct
         Public tpsVolts As Single
         Public oilInjectionPulsePerMin As Integer
         Public lcTime As Single
@@ -1011,12 +787,12 @@
         Public tpsRateOfChange As Short
         Public lambdaControlTempUnits As Single
         Public lambdaControlStartupDelayCounter As Integer
-        Public lambdaControlDesiredLambda As lambdaControlDesiredLambdaStruct
+        Public lambdaControlDesiredLambda As channelStruct
         Public mafInput As Short
-        Public maf As mafStruct
-        Public duty As dutyStruct
-        Public mafLoad As mafLoadStruct
-        Public extra As extraStruct
+        Public maf As channelStruct
+        Public duty As channelStruct
+        Public mafLoad As channelStruct
+        Public extra As channelStruct
         Public pwmXindex(,) As Byte
         Public pwmYindex(,) As Byte
         Public UIextraD() As Integer
@@ -1084,7 +860,7 @@
         Public p2ConfigStatus1Old As Byte
         Public p2ConfigStatus2Old As Byte
         Public p2ConfigStatus3Old As Byte
-        Public systemBusVoltage As systemBusVoltageStruct
+        Public systemBusVoltage As channelStruct
     End Structure
     Public Structure FactorsDataType
         Public tcIgnitionComp As Short
