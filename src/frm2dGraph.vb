@@ -31,7 +31,7 @@ Public Class frm2dGraph
         Me.DoubleBuffered = True
         Me.SetStyle(ControlStyles.AllPaintingInWmPaint, True)
         Me.SetStyle(ControlStyles.ResizeRedraw, True)
-        windowNumber = 56
+        windowNumber = GRAPH2D_WINDOW
     End Sub
 
     Private Sub frmActivated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated

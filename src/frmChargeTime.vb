@@ -38,7 +38,7 @@ Public Class frmChargeTime
         setupFlag = True
         InitializeComponent()
         ' Index into saveWindow, and the value written to windowWithFocus on activation.
-        windowNumber = 82
+        windowNumber = CHARGE_TIME_WINDOW
         Me.Text = "Coil Charge Time"
     End Sub
 

@@ -25,7 +25,7 @@ Public Class frmComp
 
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
-        windowNumber = 9
+        windowNumber = COMP_DISPLAY
         Me.Text = "Battery Compensation"
 
     End Sub

@@ -33,8 +33,8 @@ Public Class frmData
         Me.StartPosition = FormStartPosition.Manual
         Me.DoubleBuffered = True
 
-        ' Index into frmGlobal.saveWindow, also the windowWithFocus value (DATA_DISPLAY).
-        windowNumber = 3
+        ' Index into frmGlobal.saveWindow, also the windowWithFocus value.
+        windowNumber = DATA_DISPLAY
     End Sub
 
     Private Sub frmData_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated

@@ -29,7 +29,7 @@ Public Class frmDataAcquisitionChannel
         Me.MinimizeBox = False
         Me.ShowInTaskbar = False
         Me.StartPosition = FormStartPosition.Manual
-        windowNumber = 30
+        windowNumber = frmDataAcquisitionChannelWindowNumber
 
         channelList = New CheckedListBox
         With channelList

@@ -28,7 +28,7 @@ Public Class frmTables
 
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
-        windowNumber = 15
+        windowNumber = TABLE_WINDOW
         Me.Text = "Setup Tables"
 
     End Sub
