@@ -78,12 +78,12 @@ Public Class frmOutputDiagnostics
         frmGlobal.saveWindow(windowNumber).windowState = Me.WindowState
         ' When the close is cancelled, the instance is only hidden and is reused later.
         ' ResetDisables runs in both cases, so ECU disables, fixed advance and continuous outputs
-        ' never outlive the window.
+        ' never outlive the window; a window never opened has built no outputs to reset.
         If frmGlobal.overrideDisposeFlag = True Then
             e.Cancel = True 'this cancels the close event.
             Me.Visible = False
         End If
-        ResetDisables()
+        If digitalOutputCheck(0) IsNot Nothing Then ResetDisables()
         frmMain.Cursor = Cursors.Default
     End Sub
 

@@ -58,8 +58,8 @@ Public Class frmSlider
 
     Private Sub frmFormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
-        'reset data to default
-        resetData()
+        'reset data to default (once SetupFrame has built the sliders)
+        If setupFlag = False Then resetData()
 
         ' Only a user close clears the open flag. Other close reasons leave the window marked to
         ' reopen.

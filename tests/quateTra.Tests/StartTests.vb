@@ -34,4 +34,31 @@ Public Class StartTests
                          Assert.Equal(frmGlobal.TemperatureToEcuUnits(200.0!), frmGlobal.engineData.iacAdaptiveMaxTemp)
                      End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ClosingTheMainWindowClosesChildrenNeverOpened()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim closing = GetType(Form).GetMethod("OnFormClosing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                         For Each child In f.MdiChildren.Where(Function(c) Not c.Visible)
+                             closing.Invoke(child, {New FormClosingEventArgs(CloseReason.MdiFormClosing, False)})
+                         Next
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ResetStartupScreensCarriesToTheConfigWrittenAtExit()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         frmGlobal.displaySplashScreenFlag = False
+                         frmGlobal.displayOfflineScreenFlag = False
+                         f.menuResetStartup.PerformClick()
+                         GetType(frmMain).GetMethod("frmMain_Disposed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+                         frmGlobal.displaySplashScreenFlag = False
+                         frmGlobal.displayOfflineScreenFlag = False
+                         f.ReadConfigFile()
+                         Assert.True(frmGlobal.displaySplashScreenFlag)
+                         Assert.True(frmGlobal.displayOfflineScreenFlag)
+                     End Sub)
+    End Sub
 End Class
