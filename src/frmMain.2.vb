@@ -277,12 +277,17 @@ Partial Public Class frmMain
         Me.SetStyle(CType(0, ControlStyles), True)
         Me.UpdateStyles()
         SetupForms()
-        SetupAllWindows()
         SetupStatusBar()
         SetupHelp()
 
         menuDebug.Visible = False
 
+    End Sub
+
+    ' The windows saved as open are shown once the main window is shown, not in Load: an MDI child
+    ' shown during its parent's Load may never be activated, and only Activated gives it the focus.
+    Private Sub frmMain_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+        SetupAllWindows()
     End Sub
 
 #Region "FileIO"

@@ -1,3 +1,13 @@
+' The start tests run first, so that they find the windows as the program's start left them.
+<Assembly: TestCollectionOrderer("quateTra.Tests.StartTestsFirst", "quateTra.Tests")>
+
+Public Class StartTestsFirst
+    Implements ITestCollectionOrderer
+    Public Function OrderTestCollections(collections As IEnumerable(Of Abstractions.ITestCollection)) As IEnumerable(Of Abstractions.ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
+        Return collections.OrderBy(Function(c) Not c.DisplayName.EndsWith(".StartTests"))
+    End Function
+End Class
+
 Public Class StartTests
     <Fact>
     Public Sub MainFormStartsOfflineWithItsMenus()
@@ -59,6 +69,24 @@ Public Class StartTests
                          f.ReadConfigFile()
                          Assert.True(frmGlobal.displaySplashScreenFlag)
                          Assert.True(frmGlobal.displayOfflineScreenFlag)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FuelTableOpenedAtStartTakesTheFocusAndAddsToItsSelectedCells()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim g = f.frmFuelGrid
+                         f.frmIgnitionGrid.Activate()
+                         Assert.Equal(2, frmGlobal.windowWithFocus)
+                         g.Activate()
+                         Assert.Equal(1, frmGlobal.windowWithFocus)
+                         Dim before = frmGlobal.arrayData.fuel.cal(2, 3)
+                         g.Grid.ClearSelection()
+                         g.Grid(2, 3).Selected = True
+                         f.ToolStripAddSubText.Text = "0.5"
+                         g.MenuItemAdd.PerformClick()
+                         Assert.True(frmGlobal.arrayData.fuel.cal(2, 3) > before)
                      End Sub)
     End Sub
 End Class

@@ -25,7 +25,7 @@ Public Module UiThread
         AddHandler t.Tick, AddressOf AnswerDialogs
         t.Start()
         ready.Set()
-        Application.Run()
+        Application.Run(Global.quateTra.My.MyProject.Forms.frmMain)
     End Sub
 
     ''' <summary>The texts of the frmMsg messages shown so far.</summary>
@@ -86,16 +86,18 @@ Public Module UiThread
         End While
     End Sub
 
-    ''' <summary>Starts the program's main form once, as the program does: constructor and Load.</summary>
+    ''' <summary>The program's main form, run as the program runs it (Application.Run on the forms'
+    ''' thread); the first call waits until its Load has set up the windows and it has been shown.</summary>
     Public Function MainForm() As frmMain
         Dim f As frmMain = Nothing
+        If Not started Then
+            While Not started
+                Run(Sub() started = Global.quateTra.My.MyProject.Forms.frmMain.MdiChildren.Length > 0)
+                Thread.Sleep(50)
+            End While
+            Run(Sub() Pump(200))
+        End If
         Run(Sub()
-                If Not started Then
-                    Answer = "No"
-                    Global.quateTra.My.MyProject.Forms.frmMain.Show()
-                    Pump(200)
-                    started = True
-                End If
                 f = Global.quateTra.My.MyProject.Forms.frmMain
                 ' Each test begins offline, whatever a test before it connected to.
                 If frmGlobal.ecuOnline Then
