@@ -282,7 +282,7 @@ Public Class frmAntiLagControl
   Private Sub updateEnable()
     Dim enableFlag As Boolean
 
-    If engineData.lcStartChannel > LC_CHANNEL_DIGITAL_INPUT_7 Then
+    If engineData.alStartChannel > LC_CHANNEL_DIGITAL_INPUT_7 Then
       enableFlag = True
     Else
       enableFlag = False
@@ -291,7 +291,7 @@ Public Class frmAntiLagControl
     channelValueText(1).Visible = enableFlag
     channelValueLabel(1).Visible = enableFlag
 
-    If engineData.lcArmChannel > LC_CHANNEL_DIGITAL_INPUT_7 Then
+    If engineData.alArmChannel > LC_CHANNEL_DIGITAL_INPUT_7 Then
       enableFlag = True
     Else
       enableFlag = False
@@ -390,18 +390,18 @@ Public Class frmAntiLagControl
     Dim i As Integer
     Dim j As Integer
 
-    If engineData.lcEnable > 0 Then
+    If engineData.alEnable > 0 Then
       myEnable.Checked = True
     Else
       myEnable.Checked = False
     End If
 
-    If engineData.lcArmInvertFlag > 0 Then
+    If engineData.alArmInvertFlag > 0 Then
       channelCheck(0).Checked = True
     Else
       channelCheck(0).Checked = False
     End If
-    If engineData.lcStartInvertFlag > 0 Then
+    If engineData.alStartInvertFlag > 0 Then
       channelCheck(1).Checked = True
     Else
       channelCheck(1).Checked = False
@@ -409,14 +409,14 @@ Public Class frmAntiLagControl
     ' The stored channel number is used directly as the list index. lcChannelArray must therefore
     ' list channels in channel-number order. A number past the end of the list throws
     ' ArgumentOutOfRangeException.
-    channelCombo(0).SelectedIndex = CInt(engineData.lcArmChannel)
-    channelCombo(1).SelectedIndex = CInt(engineData.lcStartChannel)
+    channelCombo(0).SelectedIndex = CInt(engineData.alArmChannel)
+    channelCombo(1).SelectedIndex = CInt(engineData.alStartChannel)
 
     alDeadBandText.Text = engineData.alRevLimitRpmDeadBand.ToString("F0")
     alTypeCombo.SelectedIndex = CInt(engineData.alType)
-    alRpmText.Text = 5000
+    alRpmText.Text = engineData.alRevLimitRpm.ToString("F0")
 
-    For j = 0 To UBound(engineData.lcTimeArray)
+    For j = 0 To UBound(engineData.alFuelCompArray)
       myGrid(0).Item(j, 0).Value = EcuUnitsToPercent(engineData.alFuelCompArray(j)).ToString("F1")
       myGrid(1).Item(j, 0).Value = EcuUnitsToAngle(engineData.alIgnitionCompArray(j)).ToString("F1")
       ' The load row is shown in the unit of the engine's load type. Any other load type leaves
@@ -433,13 +433,13 @@ Public Class frmAntiLagControl
 
     myFormat = ""
     myUnit = ""
-    tempF = ecuUnitsToLc(engineData.lcArmChannel, engineData.lcArmValue, myFormat, myUnit)
+    tempF = ecuUnitsToLc(engineData.alArmChannel, engineData.alArmValue, myFormat, myUnit)
     channelValueText(0).Text = tempF.ToString(myFormat)
     channelValueLabel(0).Text = "Value " & myUnit
 
     ' ecuUnitsToLc does not assign myFormat for an RPM channel. In that case this call keeps the
     ' format left by the arm-channel call above.
-    tempF = ecuUnitsToLc(engineData.lcStartChannel, engineData.lcStartValue, myFormat, myUnit)
+    tempF = ecuUnitsToLc(engineData.alStartChannel, engineData.alStartValue, myFormat, myUnit)
     channelValueText(1).Text = tempF.ToString(myFormat)
     channelValueLabel(1).Text = "Value " & myUnit
 
@@ -631,6 +631,7 @@ Public Class frmAntiLagControl
       For i = 0 To UBound(lcTypeArray)
         .Items.Add(lcTypeArray(i))
       Next
+      AddHandler .SelectedIndexChanged, AddressOf typeComboSelectedIndexChanged
     End With
 
     alDeadBandLabel = New Label
@@ -648,9 +649,10 @@ Public Class frmAntiLagControl
       .myMinValue = 0
       .myMaxValue = 1000
       .myFormat = "F0"
-      .myValue = engineData.lcRevLimitRpmDeadBand
+      .myValue = engineData.alRevLimitRpmDeadBand
       .Text = .myValue.ToString(.myFormat)
       .TextAlign = HorizontalAlignment.Center
+      AddHandler .LostFocus, AddressOf deadBandtextLostFocus
     End With
 
     alRpmLabel = New Label
@@ -668,9 +670,10 @@ Public Class frmAntiLagControl
       .myMinValue = 0
       .myMaxValue = 30000
       .myFormat = "F0"
-      .myValue = engineData.lcRevLimitRpmDeadBand
+      .myValue = engineData.alRevLimitRpm
       .Text = .myValue.ToString(.myFormat)
       .TextAlign = HorizontalAlignment.Center
+      AddHandler .LostFocus, AddressOf rpmTextLostFocus
     End With
 
 
@@ -690,6 +693,7 @@ Public Class frmAntiLagControl
         .Items.Add(alTempTypeArray(i))
       Next
       .MyFormatFlag = TextFormatFlags.HorizontalCenter
+      AddHandler .SelectedIndexChanged, AddressOf tempComboSelectedIndexChanged
     End With
 
     tempValue = New MyTextBox
@@ -703,6 +707,7 @@ Public Class frmAntiLagControl
       .Text = .myValue.ToString(.myFormat)
       .TextAlign = HorizontalAlignment.Center
       .Width = 100
+      AddHandler .LostFocus, AddressOf tempValueLostFocus
     End With
 
     tempLabel = New Label
@@ -726,7 +731,7 @@ Public Class frmAntiLagControl
     Dim cellForeColor As Color
 
     For i As Integer = 0 To UBound(myGrid)
-      If engineData.lcEnable > 0 Then
+      If engineData.alEnable > 0 Then
         If i = 2 Then
           cellForeColor = Me.axisForeColor
           cellBackColor = Me.axisBackColor
@@ -859,10 +864,13 @@ Public Class frmAntiLagControl
       End If
     End With
 
-    Select Case gridNumber
-      Case Else
-        MsgBox("unknown")
-    End Select
+    ' Text that is not a number changes nothing; the stored values are shown again.
+    Try
+      newValue = CSng(myGrid(gridNumber).Item(e.ColumnIndex, e.RowIndex).Value)
+    Catch
+      loadData()
+      Exit Sub
+    End Try
 
     For i As Integer = selectedRowMin To selectedRowMax
       For j As Integer = selectedColMin To selectedColMax
@@ -882,23 +890,31 @@ Public Class frmAntiLagControl
   ''' </summary>
   Private Sub adjustArray(ByVal newValue As Single, ByVal col As Integer, ByVal row As Integer, ByVal index As Integer, Optional ByVal checkForIncreasingFlag As Boolean = False)
     Dim checkFlag As Boolean
-    Dim tempX As UShort
+    Dim tempX As Short
     Select Case index
       Case 2
-        tempX = TimeToEcuUnits(newValue)
+        ' The load row is entered in the unit of the engine's load type, as loadData shows it.
+        Select Case engineData.loadType
+          Case frmGlobal.LOAD_TYPE_TPS
+            tempX = PercentToEcuUnits(newValue)
+          Case frmGlobal.LOAD_TYPE_MAP
+            tempX = PressureToEcuUnits(newValue)
+          Case frmGlobal.LOAD_TYPE_MAF
+            tempX = GramsPerRevToEcuUnits(newValue)
+        End Select
         If checkForIncreasingFlag = True Then
           checkFlag = False
           Select Case col
             Case 0
-              If tempX < engineData.lcTimeArray(col + 1) Then
+              If tempX < engineData.alLoadArray(col + 1) Then
                 checkFlag = True
               End If
             Case 7
-              If tempX > engineData.lcTimeArray(col - 1) Then
+              If tempX > engineData.alLoadArray(col - 1) Then
                 checkFlag = True
               End If
             Case Else
-              If tempX < engineData.lcTimeArray(col + 1) And tempX > engineData.lcTimeArray(col - 1) Then
+              If tempX < engineData.alLoadArray(col + 1) And tempX > engineData.alLoadArray(col - 1) Then
                 checkFlag = True
               End If
           End Select
@@ -907,24 +923,22 @@ Public Class frmAntiLagControl
         End If
 
         If checkFlag = True Then
-          engineData.lcTimeArray(col) = tempX
-          myGrid(index).Item(col, row).Value = EcuUnitsToTime(tempX).ToString("F2")
+          engineData.alLoadArray(col) = tempX
+          loadData()
         Else
-          frmMain.myMsgBox("Time axis must be increasing", myMsgBoxType.Ok)
+          frmMain.myMsgBox("Load axis must be increasing", myMsgBoxType.Ok)
           loadData()
         End If
 
       Case 0
-        ' Clamped to 0..30000 first because CUShort throws an OverflowException outside 0..65535.
-        If newValue > 30000 Then
-          newValue = 30000
-        End If
-        If newValue < 0 Then
-          newValue = 0
-        End If
-        tempX = CUShort(newValue)
-        engineData.lcRevLimitRpmArray(col) = tempX
-        myGrid(index).Item(col, row).Value = tempX.ToString("F0")
+        tempX = PercentToEcuUnits(newValue)
+        engineData.alFuelCompArray(col) = tempX
+        myGrid(index).Item(col, row).Value = EcuUnitsToPercent(tempX).ToString("F1")
+
+      Case 1
+        tempX = AngleToEcuUnits(newValue)
+        engineData.alIgnitionCompArray(col) = tempX
+        myGrid(index).Item(col, row).Value = EcuUnitsToAngle(tempX).ToString("F1")
 
       Case Else
         MsgBox("unknown")
@@ -1097,8 +1111,8 @@ Public Class frmAntiLagControl
         tempB = 0
       End If
 
-      If Not tempB = engineData.lcEnable Then
-        engineData.lcEnable = tempB
+      If Not tempB = engineData.alEnable Then
+        engineData.alEnable = tempB
         writeLaunchControl()
       End If
     End If
@@ -1111,8 +1125,8 @@ Public Class frmAntiLagControl
 
     If setupFlag = False Then
       newTemp = CByte(alTypeCombo.SelectedIndex)
-      If Not engineData.lcType = newTemp Then
-        engineData.lcType = newTemp
+      If Not engineData.alType = newTemp Then
+        engineData.alType = newTemp
         writeLaunchControl()
       End If
     End If
@@ -1126,8 +1140,47 @@ Public Class frmAntiLagControl
       ' CShort rounds the box value. The box is limited to 0..1000, so the conversion cannot
       ' overflow.
       tempF = CShort(alDeadBandText.SingleValue)
-      If Not engineData.lcRevLimitRpmDeadBand = tempF Then
-        engineData.lcRevLimitRpmDeadBand = tempF
+      If Not engineData.alRevLimitRpmDeadBand = tempF Then
+        engineData.alRevLimitRpmDeadBand = tempF
+        writeLaunchControl()
+      End If
+      loadData()
+    End If
+  End Sub
+
+  Private Sub rpmTextLostFocus(ByVal sender As Object, ByVal e As EventArgs)
+    Dim tempF As Short
+
+    If setupFlag = False Then
+      ' The box is limited to 0..30000, so CShort cannot overflow.
+      tempF = CShort(alRpmText.SingleValue)
+      If Not engineData.alRevLimitRpm = tempF Then
+        engineData.alRevLimitRpm = tempF
+        writeLaunchControl()
+      End If
+      loadData()
+    End If
+  End Sub
+
+  Private Sub tempComboSelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Dim newTemp As Byte
+
+    If setupFlag = False Then
+      newTemp = CByte(tempCombo.SelectedIndex)
+      If Not engineData.alTempType = newTemp Then
+        engineData.alTempType = newTemp
+        writeLaunchControl()
+      End If
+    End If
+  End Sub
+
+  Private Sub tempValueLostFocus(ByVal sender As Object, ByVal e As EventArgs)
+    Dim tempX As Short
+
+    If setupFlag = False Then
+      tempX = TemperatureToEcuUnits(tempValue.SingleValue)
+      If Not engineData.alTempLimit = tempX Then
+        engineData.alTempLimit = tempX
         writeLaunchControl()
       End If
       loadData()
@@ -1148,13 +1201,13 @@ Public Class frmAntiLagControl
 
       Select Case index
         Case 0
-          If Not engineData.lcArmInvertFlag = tempB Then
-            engineData.lcArmInvertFlag = tempB
+          If Not engineData.alArmInvertFlag = tempB Then
+            engineData.alArmInvertFlag = tempB
             writeLaunchControl()
           End If
         Case 1
-          If Not engineData.lcStartInvertFlag = tempB Then
-            engineData.lcStartInvertFlag = tempB
+          If Not engineData.alStartInvertFlag = tempB Then
+            engineData.alStartInvertFlag = tempB
             writeLaunchControl()
           End If
       End Select
@@ -1176,13 +1229,13 @@ Public Class frmAntiLagControl
 
       Select Case index
         Case 0
-          If Not engineData.lcArmChannel = newValue Then
-            engineData.lcArmChannel = newValue
+          If Not engineData.alArmChannel = newValue Then
+            engineData.alArmChannel = newValue
             writeLaunchControl()
           End If
         Case 1
-          If Not engineData.lcStartChannel = newValue Then
-            engineData.lcStartChannel = newValue
+          If Not engineData.alStartChannel = newValue Then
+            engineData.alStartChannel = newValue
             writeLaunchControl()
           End If
       End Select
@@ -1207,16 +1260,16 @@ Public Class frmAntiLagControl
       Select Case index
         Case 0
           tempF = channelValueText(index).myValue
-          tempX = lcToEcuUnits(engineData.lcArmChannel, tempF)
-          If Not engineData.lcArmValue = tempX Then
-            engineData.lcArmValue = tempX
+          tempX = lcToEcuUnits(engineData.alArmChannel, tempF)
+          If Not engineData.alArmValue = tempX Then
+            engineData.alArmValue = tempX
             writeLaunchControl()
           End If
         Case 1
           tempF = channelValueText(index).myValue
-          tempX = lcToEcuUnits(engineData.lcStartChannel, tempF)
-          If Not engineData.lcStartValue = tempX Then
-            engineData.lcStartValue = tempX
+          tempX = lcToEcuUnits(engineData.alStartChannel, tempF)
+          If Not engineData.alStartValue = tempX Then
+            engineData.alStartValue = tempX
             writeLaunchControl()
           End If
       End Select
