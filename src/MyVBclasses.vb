@@ -663,5 +663,7 @@ Public Class simpleGrid
         Me.EnableHeadersVisualStyles = False
         Me.ShowCellToolTips = False
         Me.MultiSelect = True
+        Me.RowHeadersVisible = False
+        Me.ColumnHeadersVisible = False
     End Sub
 End Class

@@ -66,13 +66,12 @@ Partial Public Class frmDigitalInputModify
         setupFlag = True
         ' setupFlag is set before the controls and their handlers exist and stays True until
         ' SetupWindow ends, so nothing is sent before real data is loaded.
+        Font = New Drawing.Font("Arial", fontSize8, FontStyle.Regular)
         setupFrame()
 
         windowNumber = WindowName.win_frmDigitalInputModify_Fuel_Ign
         Me.Text = "Digital Inputs Modify Fuel/Ignition"
 
-
-        Font = New Drawing.Font("Arial", fontSize8, FontStyle.Regular)
 
     End Sub
 #End Region

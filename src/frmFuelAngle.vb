@@ -30,6 +30,7 @@ Public Class frmFuelAngle
 
         ' Creates dataGrid, which MoveGrids and updateValues both read. It must exist before
         ' setupFlag is cleared.
+        Me.Font = New Font("Arial", CSng(frmGlobal.fontSize8), FontStyle.Regular)
         setupDataGrid()
         setupGrids()
 
