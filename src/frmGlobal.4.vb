@@ -224,6 +224,11 @@ Partial Module frmGlobal
         saveWindow(2).width = screenWidth - 500
         saveWindow(2).height = halfHeight
 
+        saveWindow(19).top = 110 + 35
+        saveWindow(19).left = 0
+        saveWindow(19).width = screenWidth - 500
+        saveWindow(19).height = halfHeight
+
         saveWindow(5).top = 110
         saveWindow(5).left = screenWidth - 450
         saveWindow(5).width = 300
