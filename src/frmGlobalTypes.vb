@@ -54,7 +54,7 @@
     Public Structure realTimegraphType
         Public xRaw() As Integer
         Public timeCounter() As Integer
-        Public yRaw(,) As Integer
+        Public yRaw(,) As Single
         Public xData(,) As Single
         Public yData(,) As Single
         Public yMin() As Single
