@@ -219,8 +219,8 @@ Partial Module frmEthernet
 
 		Dim colorValue As Byte
 		
-        rowMod2 = CByte(row - row \ 2 * 2)
-        colMod2 = CByte(col - col \ 2 * 2)
+        rowMod2 = CByte(row - (row \ 2) * 2)
+        colMod2 = CByte(col - (col \ 2) * 2)
 		
 		
         If (rowMod2 = 0) And (colMod2 = 0) Then colorValue = value And &H3

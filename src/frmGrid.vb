@@ -1413,10 +1413,10 @@ Public Class frmGrid
                 ' paste does not wrap.
                 If ((dgv.ColumnCount - 1) >= (c + j)) Then
                     If ((r + i) < dgv.RowCount) Then
-                        ' The string is converted to Single implicitly. Text that cannot be
-                        ' converted throws, and menuItemPaste_Click reports it after any earlier
-                        ' cells have already been changed.
-                        AdjustArray(RowCells(j), c + j, r + i)
+                        ' Only the grid cell takes the value here. Text that cannot be converted
+                        ' throws, and menuItemPaste_Click reports it after any earlier grid cells
+                        ' have already been changed; nothing is stored or sent then.
+                        dgv.Rows(r + i).Cells(c + j).Value = CSng(RowCells(j))
                         dgv.Rows(r + i).Cells(c + j).Selected = True
                     End If
 
@@ -1424,8 +1424,9 @@ Public Class frmGrid
 
             Next
         Next
-        ' Each pasted cell is selected as it is written, so this call with add 0 and mult 1 keeps
-        ' the values and sends the bounding rectangle of the pasted block to the unit.
+        ' Each pasted cell is selected as it is written, so this call with add 0 and mult 1 takes
+        ' the undo snapshot before the table changes, stores the pasted values and sends the
+        ' bounding rectangle of the pasted block to the unit once.
         ModifyGrid(0, 1)
     End Sub
     ''' <summary>
