@@ -235,7 +235,7 @@ Public Class frmLambda2
                     ' stored transport table.
                     newValue = CType(thisGrid.Item(e.ColumnIndex, e.RowIndex).Value, Single)
                 Catch
-                    newValue = frmGlobal.engineData.lambdaTransportValue(e.RowIndex)
+                    newValue = frmGlobal.engineData.lambdaTransportValue(e.ColumnIndex)
                 End Try
             Case Else
                 MsgBox("endEdit: unknown")

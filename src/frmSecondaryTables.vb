@@ -321,6 +321,7 @@ Public Class frmSecondaryTables
                   frmGlobal.arrayData.desiredLambda.raw(i, j) = frmGlobal.arrayData.desiredLambdaSwapped(i, j)
                Next j
             Next i
+            frmEthernet.WritePrimarySecondaryArrays(True, 2)
 
             ' update the grid
             If (frmMain.frmDesiredLambdaGrid.Visible() = True) Then

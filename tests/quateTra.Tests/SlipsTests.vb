@@ -55,4 +55,50 @@ Public Class SlipsTests
                          Assert.Equal(FuelArrayMarkerColor(2), arrayData.fuel.backgroundColor(4, 4))
                      End Sub)
     End Sub
+
+    <Fact>
+    Public Sub TransportDelayTextThatIsNoNumberKeepsItsOwnValue()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim channel = engineData.lambda1SensorChannel, enable = engineData.lambdaEnable
+                         ' Control on, so that the window's frames are enabled.
+                         engineData.lambda1SensorChannel = 1
+                         engineData.lambdaEnable = 1
+                         engineData.lambdaTransportValue(0) = 10
+                         engineData.lambdaTransportValue(2) = 30
+                         f.MenuLambdaControl.PerformClick()
+                         ButtonIn(Forms.frmLambda, "", "Configure").PerformClick()
+                         Dim grid = AllIn(Forms.frmLambda2).OfType(Of simpleGrid)().First(Function(x) CInt(x.Tag) = 0)
+                         grid.Focus()
+                         grid.CurrentCell = grid(2, 0)
+                         Assert.True(grid.BeginEdit(True))
+                         grid.EditingControl.Text = "x"
+                         grid.EndEdit()
+                         Assert.Equal(30S, engineData.lambdaTransportValue(2))
+                         engineData.lambda1SensorChannel = channel
+                         engineData.lambdaEnable = enable
+                         Forms.frmLambda2.Close()
+                         Forms.frmLambda.Close()
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CopySecondaryToPrimaryTargetLambdaReadsBackAfterFindEcu()
+        Dim f = MainForm()
+        Try
+            Assert.True(EcuStandIn.Connect())
+            Dim target = 0US
+            UiThread.Run(Sub()
+                             target = If(arrayData.desiredLambda.raw(3, 4) = 100, 101US, 100US)
+                             arrayData.desiredLambdaSwapped(3, 4) = target
+                             f.menuSecondaryTables.PerformClick()
+                             ButtonIn(Forms.frmSecondaryTables, "Copy Secondary", "Target Lambda").PerformClick()
+                             Forms.frmSecondaryTables.Close()
+                         End Sub)
+            Assert.True(EcuStandIn.Connect())
+            UiThread.Run(Sub() Assert.Equal(target, CUShort(arrayData.desiredLambda.raw(3, 4))))
+        Finally
+            EcuStandIn.Disconnect()
+        End Try
+    End Sub
 End Class
