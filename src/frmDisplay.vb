@@ -1522,7 +1522,7 @@ Public Class frmDisplay
             Dim dispFile As New FileInfo(strFilePath)
             'Set the current directory of the program to the 
             'same directory as the file we are saving to.
-            directoryForPeDiag = Path.GetDirectoryName(strFilePath)
+            directoryForPeDisp = Path.GetDirectoryName(strFilePath)
 
             Using writer As BinaryWriter = New BinaryWriter(dispFile.OpenWrite())
 
@@ -1556,7 +1556,7 @@ Public Class frmDisplay
                 Dim dispFile As New FileInfo(strFilePath)
                 'Set the current directory of the program to the 
                 'same directory as the file we are reading from.
-                directoryForPeDiag = Path.GetDirectoryName(strFilePath)
+                directoryForPeDisp = Path.GetDirectoryName(strFilePath)
 
                 Using reader As BinaryReader = New BinaryReader(dispFile.OpenRead())
                     ' Values are stored as they are read. A short file throws partway through and

@@ -95,6 +95,7 @@ Public Class frmSensor1
     Private Sub myDoneButtonClick(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim index As Integer
         Dim retStat As Boolean
+        Dim sensorType() As Byte = {frmGlobal.engineData.airTempSensorType, frmGlobal.engineData.waterTempSensorType, frmGlobal.engineData.user1TempSensorType, frmGlobal.engineData.user2TempSensorType}
         ' The entered values are stored in engineData before the calculation, because the
         ' calculation is given only the sensor type and index, not the values.
         For index = 0 To 2
@@ -102,7 +103,7 @@ Public Class frmSensor1
         Next
         ' Only when the table computes are the values sent to the control unit. On failure the raw
         ' values saved by loadData are put back, so engineData keeps the earlier calibration.
-        retStat = frmGlobal.ComputeTemperatureArray(frmGlobal.engineData.airTempSensorType, frmGlobal.thermistorCalIndex)
+        retStat = frmGlobal.ComputeTemperatureArray(sensorType(frmGlobal.thermistorCalIndex), frmGlobal.thermistorCalIndex)
         If retStat = True Then
             frmEthernet.WriteSetupBlock()
             frmEthernet.WriteTemperatureArray(frmGlobal.thermistorCalIndex)

@@ -42,6 +42,8 @@ Public Class SlipsTests
                          Dim g = f.frmFuelGrid.Grid
                          g.ClearSelection()
                          g(4, 4).Selected = True
+                         Dim before = arrayData.fuel.backgroundColor(4, 4)
+                         ' As the fuel grid's Activated does, which Mono does not raise here.
                          windowWithFocus = FUEL_GRID
                          f.SetupMarkers(1)
                          f.MarkerButton3.PerformClick()
@@ -52,7 +54,9 @@ Public Class SlipsTests
                          f.OpenToolStripMenuItem.PerformClick()
                          UiThread.Answer = "No"
                          IO.File.Delete(file)
-                         Assert.Equal(FuelArrayMarkerColor(2), arrayData.fuel.backgroundColor(4, 4))
+                         Dim readBack = arrayData.fuel.backgroundColor(4, 4)
+                         arrayData.fuel.backgroundColor(4, 4) = before
+                         Assert.Equal(FuelArrayMarkerColor(2), readBack)
                      End Sub)
     End Sub
 
@@ -61,6 +65,7 @@ Public Class SlipsTests
         Dim f = MainForm()
         UiThread.Run(Sub()
                          Dim channel = engineData.lambda1SensorChannel, enable = engineData.lambdaEnable
+                         Dim saved = CType(engineData.lambdaTransportValue.Clone(), Short())
                          ' Control on, so that the window's frames are enabled.
                          engineData.lambda1SensorChannel = 1
                          engineData.lambdaEnable = 1
@@ -74,11 +79,13 @@ Public Class SlipsTests
                          Assert.True(grid.BeginEdit(True))
                          grid.EditingControl.Text = "x"
                          grid.EndEdit()
-                         Assert.Equal(30S, engineData.lambdaTransportValue(2))
+                         Dim kept = engineData.lambdaTransportValue(2)
                          engineData.lambda1SensorChannel = channel
                          engineData.lambdaEnable = enable
+                         engineData.lambdaTransportValue = saved
                          Forms.frmLambda2.Close()
                          Forms.frmLambda.Close()
+                         Assert.Equal(30S, kept)
                      End Sub)
     End Sub
 
@@ -100,5 +107,65 @@ Public Class SlipsTests
         Finally
             EcuStandIn.Disconnect()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub CoolantCalibrationWithAirNotUsedIsNotFlat()
+        Dim f = MainForm()
+        Dim air = 0, water = 0, channel = 0
+        Dim enabled As List(Of Form) = Nothing
+        UiThread.Run(Sub()
+                         air = engineData.airTempSensorType
+                         water = engineData.waterTempSensorType
+                         channel = engineData.waterTempSensorChannel
+                         engineData.airTempSensorType = 0
+                         engineData.waterTempSensorType = 1
+                         engineData.waterTempSensorChannel = 1
+                         f.MenuSetupSensors.PerformClick()
+                         enabled = Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Enabled).ToList()
+                         Dim b = ButtonIn(Forms.frmSensor, "Water", "Calibrate")
+                         f.BeginInvoke(New Action(Sub() b.PerformClick()))
+                     End Sub)
+        Dim shown = False
+        For i = 1 To 50
+            UiThread.Run(Sub() shown = Forms.frmSensor1.Visible)
+            If shown Then Exit For
+            Thread.Sleep(100)
+        Next
+        Dim flat = True
+        UiThread.Run(Sub()
+                         ' The resistances at 0, 20 and 80 degrees C, typed into the dialog.
+                         Dim boxes = AllIn(Forms.frmSensor1).OfType(Of MyTextBox)().ToList()
+                         boxes(0).Text = "9256" : boxes(1).Text = "3457" : boxes(2).Text = "329"
+                         AllIn(Forms.frmSensor1).OfType(Of Button)().First(Function(b) b.Text = "Calibrate").PerformClick()
+                         flat = temperatureArray(50) = temperatureArray(200)
+                     End Sub)
+        UiThread.Run(Sub()
+                         engineData.airTempSensorType = CByte(air)
+                         engineData.waterTempSensorType = CByte(water)
+                         engineData.waterTempSensorChannel = CByte(channel)
+                         Forms.frmSensor.Close()
+                         ' Under Mono the forms stay disabled once frmSensor1 ends itself with Dispose
+                         ' while it is modal (not this issue's slip).
+                         enabled.ForEach(Sub(x) x.Enabled = True)
+                     End Sub)
+        Assert.False(flat)
+    End Sub
+
+    <Fact>
+    Public Sub SavedDisplayLayoutRemembersItsFolder()
+        Dim f = MainForm()
+        Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "i16-" & Guid.NewGuid().ToString("N"))).FullName
+        UiThread.Run(Sub()
+                         Dim saved = directoryForPeDisp
+                         f.menuDisplay0.PerformClick()
+                         AnswerFileDialog(Path.Combine(folder, "layout.peDisp"))
+                         f.frmDisplayArray(0).menuSave.PerformClick()
+                         Dim remembered = directoryForPeDisp
+                         directoryForPeDisp = saved
+                         f.frmDisplayArray(0).Close()
+                         Assert.Equal(folder, remembered)
+                     End Sub)
+        Directory.Delete(folder, True)
     End Sub
 End Class
