@@ -1,0 +1,171 @@
+Imports System.Threading
+
+''' <summary>
+''' Issue 16: undo after paste, table markers, the transport-delay grid, copying the secondary target
+''' lambda table, the coolant calibration and the display layout folder, each through its window.
+''' </summary>
+Public Class SlipsTests
+
+    Private Shared ReadOnly Property Forms As Global.quateTra.My.MyProject.MyForms
+        Get
+            Return Global.quateTra.My.MyProject.Forms
+        End Get
+    End Property
+
+    Private Shared Function ButtonIn(c As Control, frame As String, text As String) As Button
+        Return AllIn(c).OfType(Of Button)().First(Function(b) b.Text = text AndAlso b.Parent.Text.StartsWith(frame))
+    End Function
+
+    <Fact>
+    Public Sub UndoAfterPasteGivesBackTheTable()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         f.MenuFuel.PerformClick()
+                         Dim g = f.frmFuelGrid.Grid
+                         Dim before = arrayData.fuel.raw(2, 3)
+                         g.ClearSelection()
+                         g(2, 3).Selected = True
+                         Clipboard.SetText((arrayData.fuel.cal(2, 3) + 1).ToString())
+                         f.frmFuelGrid.menuItemPaste.PerformClick()
+                         Assert.NotEqual(before, arrayData.fuel.raw(2, 3))
+                         f.frmFuelGrid.menuUndo.PerformClick()
+                         Assert.Equal(before, arrayData.fuel.raw(2, 3))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub MarkerOnCell44ReadsBackFromTheSavedFile()
+        Dim f = MainForm()
+        Dim file = Path.Combine(Path.GetTempPath(), "i16-" & Guid.NewGuid().ToString("N") & ".ped")
+        UiThread.Run(Sub()
+                         f.MenuFuel.PerformClick()
+                         Dim g = f.frmFuelGrid.Grid
+                         g.ClearSelection()
+                         g(4, 4).Selected = True
+                         Dim before = arrayData.fuel.backgroundColor(4, 4)
+                         ' As the fuel grid's Activated does, which Mono does not raise here.
+                         windowWithFocus = FUEL_GRID
+                         f.SetupMarkers(1)
+                         f.MarkerButton3.PerformClick()
+                         UiThread.Answer = "OK"
+                         AnswerFileDialog(file)
+                         f.SaveToolStripMenuItem.PerformClick()
+                         AnswerFileDialog(file)
+                         f.OpenToolStripMenuItem.PerformClick()
+                         UiThread.Answer = "No"
+                         IO.File.Delete(file)
+                         Dim readBack = arrayData.fuel.backgroundColor(4, 4)
+                         arrayData.fuel.backgroundColor(4, 4) = before
+                         Assert.Equal(FuelArrayMarkerColor(2), readBack)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TransportDelayTextThatIsNoNumberKeepsItsOwnValue()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim channel = engineData.lambda1SensorChannel, enable = engineData.lambdaEnable
+                         Dim saved = CType(engineData.lambdaTransportValue.Clone(), Short())
+                         ' Control on, so that the window's frames are enabled.
+                         engineData.lambda1SensorChannel = 1
+                         engineData.lambdaEnable = 1
+                         engineData.lambdaTransportValue(0) = 10
+                         engineData.lambdaTransportValue(2) = 30
+                         f.MenuLambdaControl.PerformClick()
+                         ButtonIn(Forms.frmLambda, "", "Configure").PerformClick()
+                         Dim grid = AllIn(Forms.frmLambda2).OfType(Of simpleGrid)().First(Function(x) CInt(x.Tag) = 0)
+                         grid.Focus()
+                         grid.CurrentCell = grid(2, 0)
+                         Assert.True(grid.BeginEdit(True))
+                         grid.EditingControl.Text = "x"
+                         grid.EndEdit()
+                         Dim kept = engineData.lambdaTransportValue(2)
+                         engineData.lambda1SensorChannel = channel
+                         engineData.lambdaEnable = enable
+                         engineData.lambdaTransportValue = saved
+                         Forms.frmLambda2.Close()
+                         Forms.frmLambda.Close()
+                         Assert.Equal(30S, kept)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CopySecondaryToPrimaryTargetLambdaReadsBackAfterFindEcu()
+        Dim f = MainForm()
+        Try
+            Assert.True(EcuStandIn.Connect())
+            Dim target = 0US
+            UiThread.Run(Sub()
+                             target = If(arrayData.desiredLambda.raw(3, 4) = 100, 101US, 100US)
+                             arrayData.desiredLambdaSwapped(3, 4) = target
+                             f.menuSecondaryTables.PerformClick()
+                             ButtonIn(Forms.frmSecondaryTables, "Copy Secondary", "Target Lambda").PerformClick()
+                             Forms.frmSecondaryTables.Close()
+                         End Sub)
+            Assert.True(EcuStandIn.Connect())
+            UiThread.Run(Sub() Assert.Equal(target, CUShort(arrayData.desiredLambda.raw(3, 4))))
+        Finally
+            EcuStandIn.Disconnect()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CoolantCalibrationWithAirNotUsedIsNotFlat()
+        Dim f = MainForm()
+        Dim air = 0, water = 0, channel = 0
+        Dim enabled As List(Of Form) = Nothing
+        UiThread.Run(Sub()
+                         air = engineData.airTempSensorType
+                         water = engineData.waterTempSensorType
+                         channel = engineData.waterTempSensorChannel
+                         engineData.airTempSensorType = 0
+                         engineData.waterTempSensorType = 1
+                         engineData.waterTempSensorChannel = 1
+                         f.MenuSetupSensors.PerformClick()
+                         enabled = Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Enabled).ToList()
+                         Dim b = ButtonIn(Forms.frmSensor, "Water", "Calibrate")
+                         f.BeginInvoke(New Action(Sub() b.PerformClick()))
+                     End Sub)
+        Dim shown = False
+        For i = 1 To 50
+            UiThread.Run(Sub() shown = Forms.frmSensor1.Visible)
+            If shown Then Exit For
+            Thread.Sleep(100)
+        Next
+        Dim flat = True
+        UiThread.Run(Sub()
+                         ' The resistances at 0, 20 and 80 degrees C, typed into the dialog.
+                         Dim boxes = AllIn(Forms.frmSensor1).OfType(Of MyTextBox)().ToList()
+                         boxes(0).Text = "9256" : boxes(1).Text = "3457" : boxes(2).Text = "329"
+                         AllIn(Forms.frmSensor1).OfType(Of Button)().First(Function(b) b.Text = "Calibrate").PerformClick()
+                         flat = temperatureArray(50) = temperatureArray(200)
+                     End Sub)
+        UiThread.Run(Sub()
+                         engineData.airTempSensorType = CByte(air)
+                         engineData.waterTempSensorType = CByte(water)
+                         engineData.waterTempSensorChannel = CByte(channel)
+                         Forms.frmSensor.Close()
+                         ' Under Mono the forms stay disabled once frmSensor1 ends itself with Dispose
+                         ' while it is modal (not this issue's slip).
+                         enabled.ForEach(Sub(x) x.Enabled = True)
+                     End Sub)
+        Assert.False(flat)
+    End Sub
+
+    <Fact>
+    Public Sub SavedDisplayLayoutRemembersItsFolder()
+        Dim f = MainForm()
+        Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "i16-" & Guid.NewGuid().ToString("N"))).FullName
+        UiThread.Run(Sub()
+                         Dim saved = directoryForPeDisp
+                         f.menuDisplay0.PerformClick()
+                         AnswerFileDialog(Path.Combine(folder, "layout.peDisp"))
+                         f.frmDisplayArray(0).menuSave.PerformClick()
+                         Dim remembered = directoryForPeDisp
+                         directoryForPeDisp = saved
+                         f.frmDisplayArray(0).Close()
+                         Assert.Equal(folder, remembered)
+                     End Sub)
+        Directory.Delete(folder, True)
+    End Sub
+End Class
