@@ -219,13 +219,13 @@ Public Class frmLambda2
                     loadLevel = frmGlobal.engineData.loadType
                     Select Case loadLevel
                         Case frmGlobal.LOAD_TYPE_TPS
-                            newLoad = frmGlobal.EcuUnitsToPercent(frmGlobal.engineData.lambdaTransportLoad(e.RowIndex))
+                            newLoad = frmGlobal.EcuUnitsToPercent(frmGlobal.engineData.lambdaTransportLoad(e.ColumnIndex))
                             newValue = CType(newLoad.ToString("F1"), Single)
                         Case frmGlobal.LOAD_TYPE_MAP
-                            newLoad = frmGlobal.EcuUnitsToPressure(frmGlobal.engineData.lambdaTransportLoad(e.RowIndex))
+                            newLoad = frmGlobal.EcuUnitsToPressure(frmGlobal.engineData.lambdaTransportLoad(e.ColumnIndex))
                             newValue = CType(newLoad.ToString("F1"), Single)
                         Case frmGlobal.LOAD_TYPE_MAF
-                            newLoad = frmGlobal.EcuUnitsToGramsPerRev(frmGlobal.engineData.lambdaTransportLoad(e.RowIndex))
+                            newLoad = frmGlobal.EcuUnitsToGramsPerRev(frmGlobal.engineData.lambdaTransportLoad(e.ColumnIndex))
                             newValue = CType(newLoad.ToString("F1"), Single)
                     End Select
                 End Try

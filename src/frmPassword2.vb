@@ -115,7 +115,7 @@ Public Class frmPassword2
                 Next j
             Case 2
                 'done button
-                Me.Dispose()
+                Me.Close() : Me.Dispose()
         End Select
         ' Done never sets the flag, so no update runs after the form is disposed.
         If doNotCheckNowFlag Then

@@ -113,13 +113,13 @@ Public Class frmSensor1
             Next
         End If
         ' On failure the dialog stays open so the entries can be corrected.
-        If retStat = True Then Dispose()
+        If retStat = True Then Close() : Dispose()
 
     End Sub
 
     Private Sub myCancelButtonClick(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Cancel writes nothing; engineData changes only in myDoneButtonClick.
-        Dispose()
+        Close() : Dispose()
     End Sub
 
     Private Sub frmSensor1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load

@@ -172,12 +172,12 @@ Public Class frmSensor2
 
     ' Done button clicked
     Private Sub myDoneButtonClick(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.Dispose()
+        Me.Close() : Me.Dispose()
     End Sub
 
     ' Cancel button clicked
     Private Sub myCancelButtonClick(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.Dispose()
+        Me.Close() : Me.Dispose()
     End Sub
 
     Private Sub frmSensor2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

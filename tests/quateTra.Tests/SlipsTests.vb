@@ -66,6 +66,9 @@ Public Class SlipsTests
         UiThread.Run(Sub()
                          Dim channel = engineData.lambda1SensorChannel, enable = engineData.lambdaEnable
                          Dim saved = CType(engineData.lambdaTransportValue.Clone(), Short())
+                         Dim savedLoad = engineData.lambdaTransportLoad, loadType = engineData.loadType
+                         engineData.loadType = LOAD_TYPE_TPS
+                         engineData.lambdaTransportLoad = {0S, 250S, 500S, 1000S}
                          ' Control on, so that the window's frames are enabled.
                          engineData.lambda1SensorChannel = 1
                          engineData.lambdaEnable = 1
@@ -80,9 +83,21 @@ Public Class SlipsTests
                          grid.EditingControl.Text = "x"
                          grid.EndEdit()
                          Dim kept = engineData.lambdaTransportValue(2)
+                         ' The load row likewise falls back to its own column, which passes the
+                         ' increasing-axis check.
+                         Dim load = AllIn(Forms.frmLambda2).OfType(Of simpleGrid)().First(Function(x) CInt(x.Tag) = 1)
+                         UiThread.Messages.Clear()
+                         load.Focus()
+                         load.CurrentCell = load(2, 0)
+                         load.BeginEdit(True)
+                         load.EditingControl.Text = "x"
+                         load.EndEdit()
+                         Assert.DoesNotContain(UiThread.Messages, Function(m) m.Contains("increasing"))
                          engineData.lambda1SensorChannel = channel
                          engineData.lambdaEnable = enable
                          engineData.lambdaTransportValue = saved
+                         engineData.lambdaTransportLoad = savedLoad
+                         engineData.loadType = loadType
                          Forms.frmLambda2.Close()
                          Forms.frmLambda.Close()
                          Assert.Equal(30S, kept)
@@ -113,7 +128,6 @@ Public Class SlipsTests
     Public Sub CoolantCalibrationWithAirNotUsedIsNotFlat()
         Dim f = MainForm()
         Dim air = 0, water = 0, channel = 0
-        Dim enabled As List(Of Form) = Nothing
         UiThread.Run(Sub()
                          air = engineData.airTempSensorType
                          water = engineData.waterTempSensorType
@@ -122,7 +136,6 @@ Public Class SlipsTests
                          engineData.waterTempSensorType = 1
                          engineData.waterTempSensorChannel = 1
                          f.MenuSetupSensors.PerformClick()
-                         enabled = Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Enabled).ToList()
                          Dim b = ButtonIn(Forms.frmSensor, "Water", "Calibrate")
                          f.BeginInvoke(New Action(Sub() b.PerformClick()))
                      End Sub)
@@ -145,11 +158,12 @@ Public Class SlipsTests
                          engineData.waterTempSensorType = CByte(water)
                          engineData.waterTempSensorChannel = CByte(channel)
                          Forms.frmSensor.Close()
-                         ' Under Mono the forms stay disabled once frmSensor1 ends itself with Dispose
-                         ' while it is modal (not this issue's slip).
-                         enabled.ForEach(Sub(x) x.Enabled = True)
                      End Sub)
+        ' The dialog is gone and the program's windows take input again.
+        Dim disabled = ""
+        UiThread.Run(Sub() disabled = String.Join(",", Application.OpenForms.Cast(Of Form)().Where(Function(x) Not x.Enabled).Select(Function(x) x.Name)))
         Assert.False(flat)
+        Assert.Equal("", disabled)
     End Sub
 
     <Fact>
