@@ -43,7 +43,7 @@ Public Class SlipsTests
                          g.ClearSelection()
                          g(4, 4).Selected = True
                          Dim before = arrayData.fuel.backgroundColor(4, 4)
-                         ' As the fuel grid's Activated does, which Mono does not raise here.
+                         ' As the fuel grid's Activated does.
                          windowWithFocus = FUEL_GRID
                          f.SetupMarkers(1)
                          f.MarkerButton3.PerformClick()
