@@ -49,9 +49,7 @@ Public Class AntiLagTests
         grid.BeginEdit(True)
         grid.EditingControl.Text = "110"
         grid.EndEdit()
-        Dim box = DeadBand(form)
-        box.Text = "180"
-        GetType(Control).GetMethod("OnLostFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {EventArgs.Empty})
+        LeaveBox(DeadBand(form), "180")
     End Sub
 
     Private Shared Function Open(f As frmMain) As Form

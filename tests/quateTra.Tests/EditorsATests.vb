@@ -1,5 +1,3 @@
-Imports System.Threading
-
 ''' <summary>
 ''' The Setup Tables, Battery Compensation and Coil Charge Time editors, opened as their menus open
 ''' them, offline: a grid edit reaches the calibration.
@@ -35,13 +33,7 @@ Public Class EditorsATests
     ''' <summary>Setup Tables as its menu opens it: modally, so from the message loop, and worked on
     ''' while it waits.</summary>
     Private Shared Sub OpenSetupTables(f As frmMain)
-        UiThread.Run(Sub() f.BeginInvoke(New Action(Sub() f.MenuSetupTables.PerformClick())))
-        Dim shown = False
-        For i = 1 To 50
-            UiThread.Run(Sub() shown = Forms.frmTables.Visible)
-            If shown Then Exit For
-            Thread.Sleep(100)
-        Next
+        OpenModal(Sub() f.MenuSetupTables.PerformClick(), Function() Forms.frmTables.Visible)
     End Sub
 
     <Fact>

@@ -107,11 +107,6 @@ Public Class EditorsBTests
     End Sub
 
     ''' <summary>Types text into a box and leaves it.</summary>
-    Private Sub LeaveBox(box As MyTextBox, text As String)
-        box.Text = text
-        GetType(Control).GetMethod("OnLostFocus", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).Invoke(box, {EventArgs.Empty})
-    End Sub
-
     Private Function Find(Of T As Control)(parent As Control, tag As Integer) As T
         For Each c As Control In parent.Controls
             If TypeOf c Is T AndAlso c.Tag IsNot Nothing AndAlso CInt(c.Tag) = tag Then Return CType(c, T)

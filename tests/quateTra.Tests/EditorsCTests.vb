@@ -20,12 +20,6 @@ Public Class EditorsCTests
         Return Nothing
     End Function
 
-    ''' <summary>Types the text and leaves the box, as the user does.</summary>
-    Private Shared Sub Enter(box As TextBox, text As String)
-        box.Text = text
-        GetType(Control).GetMethod("OnLostFocus", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(box, {EventArgs.Empty})
-    End Sub
-
     <Fact>
     Public Sub DigitalInputTypeAndFixedAngleAreKept()
         Dim f = MainForm()
@@ -35,7 +29,7 @@ Public Class EditorsCTests
                          Assert.True(Forms.frmDigitalInput.Visible)
                          Find(Of MyComboBox)(Forms.frmDigitalInput, 2).SelectedIndex = frmGlobal.DIGITAL_INPUT_TYPE_FIXED_ADVANCE
                          Assert.Equal(frmGlobal.DIGITAL_INPUT_TYPE_FIXED_ADVANCE, CInt(frmGlobal.engineData.digitalInputType(2)))
-                         Enter(Find(Of MyTextBox)(Forms.frmDigitalInput, 2), "12.5")
+                         LeaveBox(Find(Of MyTextBox)(Forms.frmDigitalInput, 2), "12.5")
                          Assert.Equal(125S, frmGlobal.engineData.digitalInputFixedAdvance(2))
                          frmGlobal.engineData.digitalInputType(2) = oldType
                          frmGlobal.engineData.digitalInputFixedAdvance(2) = angle
@@ -67,7 +61,7 @@ Public Class EditorsCTests
                          Assert.True(Forms.frmCanBus.Visible)
                          Find(Of MyComboBox)(Forms.frmCanBus, 4).SelectedIndex = 3
                          Assert.Equal(3, CInt(frmGlobal.engineData.canBusChannelList(4)))
-                         Enter(Find(Of MyTextBox)(Forms.frmCanBus, 7), "300")
+                         LeaveBox(Find(Of MyTextBox)(Forms.frmCanBus, 7), "300")
                          Assert.Equal(255, CInt(frmGlobal.engineData.canBusChannelMapping(7)))
                          frmGlobal.engineData.canBusChannelList(4) = channel
                          frmGlobal.engineData.canBusChannelMapping(7) = mapping
@@ -81,10 +75,10 @@ Public Class EditorsCTests
                          Dim saved = frmGlobal.dataExpander(3)
                          f.OpenDataExpander()
                          Assert.True(Forms.frmDataExpander.Visible)
-                         Enter(Find(Of MyStringBox)(Forms.frmDataExpander, 3), "Oil Pressure")
+                         LeaveBox(Find(Of MyStringBox)(Forms.frmDataExpander, 3), "Oil Pressure")
                          Assert.Equal("Oil Pres", frmGlobal.dataExpander(3).nameString)
                          Assert.Equal("Oil Pres", frmGlobal.ByteArrayToString(frmGlobal.dataExpander(3).nameArray))
-                         Enter(Find(Of MyTextBox)(Forms.frmDataExpander, 3), "2.5")
+                         LeaveBox(Find(Of MyTextBox)(Forms.frmDataExpander, 3), "2.5")
                          Assert.Equal(2.5!, frmGlobal.ByteArrayToSingle(frmGlobal.dataExpander(3).scaleArray))
                          frmGlobal.dataExpander(3) = saved
                      End Sub)
@@ -101,7 +95,7 @@ Public Class EditorsCTests
                              f.menuCanBus.PerformClick()
                              Find(Of MyComboBox)(Forms.frmCanBus, 2).SelectedIndex = 4
                              f.OpenDataExpander()
-                             Enter(Find(Of MyStringBox)(Forms.frmDataExpander, 5), "Boost")
+                             LeaveBox(Find(Of MyStringBox)(Forms.frmDataExpander, 5), "Boost")
                          End Sub)
             Assert.True(EcuStandIn.Connect())
             UiThread.Run(Sub()

@@ -1,5 +1,3 @@
-Imports System.Threading
-
 ''' <summary>
 ''' Issue 16: undo after paste, table markers, the transport-delay grid, copying the secondary target
 ''' lambda table, the coolant calibration and the display layout folder, each through its window.
@@ -128,6 +126,7 @@ Public Class SlipsTests
     Public Sub CoolantCalibrationWithAirNotUsedIsNotFlat()
         Dim f = MainForm()
         Dim air = 0, water = 0, channel = 0
+        Dim calibrate As Button = Nothing
         UiThread.Run(Sub()
                          air = engineData.airTempSensorType
                          water = engineData.waterTempSensorType
@@ -136,15 +135,9 @@ Public Class SlipsTests
                          engineData.waterTempSensorType = 1
                          engineData.waterTempSensorChannel = 1
                          f.MenuSetupSensors.PerformClick()
-                         Dim b = ButtonIn(Forms.frmSensor, "Water", "Calibrate")
-                         f.BeginInvoke(New Action(Sub() b.PerformClick()))
+                         calibrate = ButtonIn(Forms.frmSensor, "Water", "Calibrate")
                      End Sub)
-        Dim shown = False
-        For i = 1 To 50
-            UiThread.Run(Sub() shown = Forms.frmSensor1.Visible)
-            If shown Then Exit For
-            Thread.Sleep(100)
-        Next
+        OpenModal(Sub() calibrate.PerformClick(), Function() Forms.frmSensor1.Visible)
         Dim flat = True
         UiThread.Run(Sub()
                          ' The resistances at 0, 20 and 80 degrees C, typed into the dialog.

@@ -113,6 +113,24 @@ Public Module UiThread
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllIn(x)))
     End Function
 
+    ''' <summary>Types the text into the box and leaves it, as the user does.</summary>
+    Public Sub LeaveBox(box As TextBox, text As String)
+        box.Text = text
+        GetType(Control).GetMethod("OnLostFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Clicks, from the message loop, what opens a modal form, as a menu or button opens it,
+    ''' and waits (up to 5 s) until the form is shown, so that the test works on it while it waits.</summary>
+    Public Sub OpenModal(click As Action, shown As Func(Of Boolean))
+        Run(Sub() host.BeginInvoke(click))
+        Dim visible = False
+        For i = 1 To 50
+            Run(Sub() visible = shown())
+            If visible Then Exit For
+            Thread.Sleep(100)
+        Next
+    End Sub
+
     ''' <summary>Types fileName into the program's next file dialog and presses its Open or Save.</summary>
     Public Sub AnswerFileDialog(fileName As String)
         Dim t As New System.Windows.Forms.Timer With {.Interval = 50}
