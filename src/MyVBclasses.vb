@@ -14,6 +14,7 @@ Public Class MyComboBox
     ''' </summary>
     Private Sub MyComboBox_DropDown(sender As Object, e As System.EventArgs) Handles MyBase.DropDown
         _dropDownFlag = True
+        _onMouseWheel = False
     End Sub
     Private Sub MyComboBox_DropDownClosed(sender As Object, e As System.EventArgs) Handles MyBase.DropDownClosed
         _dropDownFlag = False
@@ -230,6 +231,12 @@ Public Class MyDataGridView
             e.Graphics.DrawString(myString, e.CellStyle.Font, myBackColorBrush, e.CellBounds, myStrFormat)
             e.Handled = True
         End If
+        myColorBorder.Dispose()
+        myBlackLine.Dispose()
+        myGridColorBrush.Dispose()
+        backColorBrush.Dispose()
+        myBackColorBrush.Dispose()
+        myStrFormat.Dispose()
         ' The top-left corner cell matches neither block and gets the default painting.
         If e.Handled = False Then
             MyBase.OnCellPainting(e)
@@ -239,6 +246,7 @@ Public Class MyDataGridView
     Private Sub MyDataGridView_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs) Handles MyBase.EditingControlShowing
         ' The cast assumes text box editing cells; any other editing control would throw here.
         Dim tb As TextBox = CType(e.Control, TextBox)
+        RemoveHandler tb.KeyPress, AddressOf TextBox_KeyPress
         AddHandler tb.KeyPress, AddressOf TextBox_KeyPress
     End Sub
     Private Sub TextBox_KeyPress(sender As Object, e As KeyPressEventArgs)
@@ -488,6 +496,7 @@ Public Class MyOtherDataGridView
 
     Private Sub MyOtherDataGridView_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs) Handles MyBase.EditingControlShowing
         Dim tb As TextBox = CType(e.Control, TextBox)
+        RemoveHandler tb.KeyPress, AddressOf TextBox_KeyPress
         AddHandler tb.KeyPress, AddressOf TextBox_KeyPress
     End Sub
     Private Sub TextBox_KeyPress(sender As Object, e As KeyPressEventArgs)
@@ -534,8 +543,11 @@ Public Class MyFrameBox
         textRect.X = textRect.X + 6
         textRect.Width = CInt(tSize.Width + 4)
         textRect.Height = CInt(tSize.Height)
-        e.Graphics.FillRectangle(New System.Drawing.SolidBrush(Me.BackColor), textRect)
-        e.Graphics.DrawString(Me.Text, Me.Font, New System.Drawing.SolidBrush(Me.ForeColor), textRect)
+        Using backBrush As New System.Drawing.SolidBrush(Me.BackColor), foreBrush As New System.Drawing.SolidBrush(Me.ForeColor)
+            e.Graphics.FillRectangle(backBrush, textRect)
+            e.Graphics.DrawString(Me.Text, Me.Font, foreBrush, textRect)
+        End Using
+        borderPen.Dispose()
     End Sub
 End Class
 
