@@ -86,6 +86,11 @@ Public Class displayGrid
             e.Graphics.DrawString(CStr(e.Value), e.CellStyle.Font, txt, e.CellBounds, sf)
         Catch
 
+        Finally
+            bgc2.Dispose()
+            txt.Dispose()
+            sf.Dispose()
+            pegrid.Dispose()
         End Try
         If e.Handled = False Then
             MyBase.OnCellPainting(e)
