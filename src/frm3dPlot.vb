@@ -395,7 +395,7 @@ Public Class frm3dPlot
         For i = 1 To iMax
             xInc = xData(i)
             If xInc > xMax Then xMax = xInc
-            If xInc < xMin Then xMin = 0
+            If xInc < xMin Then xMin = xInc
         Next i
 
         yMax = yData(0)
@@ -913,6 +913,8 @@ Public Class frm3dPlot
                             e.FillEllipse(currentPointBrush, x1 - ellipseWidthHeight, y1 - ellipseWidthHeight, 2 * ellipseWidthHeight, 2 * ellipseWidthHeight)
 
                     End Select
+                    If currentPointBrush IsNot Nothing Then currentPointBrush.Dispose()
+                    currentPointBrush = Nothing
                 Next j
             Next i
         End If
@@ -1033,6 +1035,12 @@ Public Class frm3dPlot
             Case Else
                 Debug.Print("fix this")
         End Select
+
+        current.Dispose()
+        axes1.Dispose()
+        axes2.Dispose()
+        marker1.Dispose()
+        marker2.Dispose()
 
     End Sub
 
