@@ -329,6 +329,7 @@ Public Class frmBasic
             value = myTrackBar(i).Value.ToString("F0") + " " & myDegChar
         End If
         Dim sf As SizeF = dc.MeasureString(value, font)
+        dc.Dispose()
         myTrackBarLabel(i).Text = value
         Dim left = myTrackBarFrame(i).Width - sf.Width - 20
         Dim top = myTrackBar(i).Top + (myTrackBar(i).Height / 2) - sf.Height / 2
@@ -342,6 +343,7 @@ Public Class frmBasic
         value = "Idle" + vbCrLf + "Rpm" + vbCrLf + "Bump" + vbCrLf
         value += myIdleTrackBar.Value.ToString("F0")
         Dim sf As SizeF = dc.MeasureString(value, font)
+        dc.Dispose()
         myIdleTrackBarLabel.Text = value
         Dim left = myIdleTrackBar.Right + 10
         Dim top = myIdleTrackBar.Top + (myIdleTrackBar.Height / 2) - sf.Height / 2
