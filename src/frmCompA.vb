@@ -684,7 +684,7 @@ Public Class frmCompA
 
                 Case 3 'water temp Ignition
 
-                    dataGrid(1, 1).Value = (compFactors.airTempIgnitionComp / 10).ToString("F1") & myDegChar
+                    dataGrid(1, 1).Value = (compFactors.waterTempIgnitionComp / 10).ToString("F1") & myDegChar
                     dataGrid(1, 2).Value = realTimeData.water.cal.ToString(realTimeData.water.format) & realTimeData.water.unit
 
             End Select
@@ -1297,7 +1297,14 @@ Public Class frmCompA
             Try
                 newValue = CSng(loadGrid(0, e.RowIndex()).Value)
             Catch
-                newValue = engineData.comp(myIndex).loadArray(e.RowIndex)
+                Select Case engineData.loadType
+                    Case LOAD_TYPE_TPS
+                        newValue = EcuUnitsToPercent(engineData.comp(myIndex).loadArray(e.RowIndex))
+                    Case LOAD_TYPE_MAP
+                        newValue = EcuUnitsToPressure(engineData.comp(myIndex).loadArray(e.RowIndex))
+                    Case LOAD_TYPE_MAF
+                        newValue = EcuUnitsToGramsPerRev(engineData.comp(myIndex).loadArray(e.RowIndex))
+                End Select
             End Try
 
             For r As Integer = selectedRowMin To selectedRowMax
@@ -1331,7 +1338,7 @@ Public Class frmCompA
             Try
                 newValue = CSng(tempGrid(e.ColumnIndex(), 0).Value)
             Catch
-                newValue = engineData.comp(myIndex).tempArray(e.ColumnIndex())
+                newValue = EcuUnitsToTemperature(engineData.comp(myIndex).tempArray(e.ColumnIndex()))
             End Try
 
             For c As Integer = selectedColMin To selectedColMax
