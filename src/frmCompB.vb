@@ -1374,7 +1374,9 @@ Partial Public Class frmCompB
         ps = 7
         ts = 3
         lookupX1 = 0
+        lookupX2 = 0
         lookupY1 = 0
+        lookupY2 = 0
 
         Select Case myIndex
             Case 1
