@@ -786,7 +786,7 @@ Public Class frmCompMap
         Dim value As Single
         Dim index As Integer
 
-        mapGrid.Item(e.ColumnIndex, e.RowIndex).Style.BackColor = myColor
+        mapGrid.Item(e.ColumnIndex, e.RowIndex).Style.BackColor = axisBackColor
 
         ' Escape cancels the edit without touching the stored arrays or sending anything.
         If mapGrid.myEscKeyPressedFlag = True Then
