@@ -197,7 +197,7 @@ Public Class frmCylinderIgnition
             ElseIf l = frmGlobal.CYLINDER_COMP_IGNITION_TYPE_RPM Then
                 Me.inputGrid.Item(i, 0).Value = (frmGlobal.engineData.cylinderCompIgnitionInputArray(i)).ToString("F0")
             ElseIf l = frmGlobal.CYLINDER_COMP_IGNITION_TYPE_TPS Then
-                Me.inputGrid.Item(i, 0).Value = frmGlobal.EcuUnitsToAngle(frmGlobal.engineData.cylinderCompIgnitionInputArray(i)).ToString("F1")
+                Me.inputGrid.Item(i, 0).Value = frmGlobal.EcuUnitsToPercent(frmGlobal.engineData.cylinderCompIgnitionInputArray(i)).ToString("F1")
             Else
                 MsgBox("bad data")
             End If
