@@ -600,7 +600,7 @@ Public Class frmDataAcquisition
                     engineData.dataAcqStartValue = VoltsToEcuUnits(3.0F, 5.0F)
 
                 Case DATA_ACQ_START_CONDITION_ANALOG_8
-                    engineData.dataAcqStartValue = VoltsToEcuUnits(8.0F, 5.0F)
+                    engineData.dataAcqStartValue = VoltsToEcuUnits(8.0F, 22.0F)
 
                 Case DATA_ACQ_START_CONDITION_FREQ_1 To DATA_ACQ_START_CONDITION_FREQ_4
                     engineData.dataAcqStartValue = 100
@@ -1199,10 +1199,9 @@ Public Class frmDataAcquisition
         '' figure out which page is the last page that has real data
         endPage = realTimeData.dataAcqPage - 1
         ' endPage is the last page holding data, one before the current write page. When the write
-        ' page is 0 it is set to pageLength, which the wrap test further down resets to 0 and so
-        ' never matches.
+        ' page is 0 it is set to the last page of the device, pageLength - 1.
         If (endPage < 0) Then
-            endPage = pageLength
+            endPage = pageLength - 1
         End If
 
         ' The start page is endPage minus the requested page count. Example: endPage 100 with 5455
@@ -1246,7 +1245,7 @@ Public Class frmDataAcquisition
                 ' The name must contain ".csv". If it does not, IndexOf returns -1 and Mid is
                 ' given a negative length. Example: "C:\logs\run.csv" has ".csv" at index 11, so
                 ' Mid keeps "C:\logs\run".
-                extensionPosition = fileName.IndexOf(".csv")
+                extensionPosition = fileName.IndexOf(".csv", StringComparison.OrdinalIgnoreCase)
                 fileName = Mid(fileName, 1, extensionPosition)
 
                 lastPageFlag = False
@@ -1367,6 +1366,8 @@ Public Class frmDataAcquisition
                                             result = frmEthernet.ReadDataAcqPage(calcPageOffset, LowByteUI(errorCount))
                                         End If
                                     End If
+                                End If
+                                If result Then
                                     debugData = calcPageOffset
                                     decodeErrorFlag = DecodePage(False, MyWriter)
 
@@ -1413,6 +1414,10 @@ Public Class frmDataAcquisition
                                         End If
                                         errorCount = 0
                                         errorFlag = True
+                                        If calcPageOffset = endPage Then
+                                            endOfFileFlag = True
+                                            lastPageFlag = True
+                                        End If
                                     End If
                                 End If
                                 ' This lets MyCancelButton_Click run between pages. It is the only
@@ -2367,7 +2372,7 @@ Public Class frmDataAcquisition
             End If
 
             If (dataAcquisitionSaveList(15) And &H1) Then
-                lineData = lineData + "pwmCtrlDesired[0]" + ","
+                lineData = lineData + "pwmCtrlDesired[1]" + ","
                 dataAcquisitionListCount = dataAcquisitionListCount + 1
             End If
             If (dataAcquisitionSaveList(15) And &H2) Then
@@ -3127,9 +3132,9 @@ Public Class frmDataAcquisition
             If dataAcquisitionSaveList(6) And &H80 Then
                 'Analog #7 (volts)
                 If dataAcquisitionUser2enable > 0 Then
-                    ' This temperature path uses the same offset and scale entries (index 4) as
-                    ' the path for the channel above.
-                    data = (((x(i) * 256) + x(i + 1)) / 10 - dataAcquisitionAnalogOffset(4).calValue) * dataAcquisitionAnalogScale(4).calValue
+                    ' This temperature path uses this channel's own offset and scale entries
+                    ' (index 6).
+                    data = (((x(i) * 256) + x(i + 1)) / 10 - dataAcquisitionAnalogOffset(6).calValue) * dataAcquisitionAnalogScale(6).calValue
                     If dataAcquisitionTemperatureType = 1 Then
                         data = (data - 32.2) * 5.0 / 9.0
                     End If
