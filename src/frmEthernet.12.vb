@@ -295,8 +295,8 @@ Module frmEthernet
                 engineData.alStartValue = SignedIntConversion(returnMessage(headerLength + 8), returnMessage(headerLength + 9))
                 engineData.alRevLimitRpmDeadBand = SignedIntConversion(returnMessage(headerLength + 10), returnMessage(headerLength + 11))
                 engineData.alRevLimitRpm = SignedIntConversion(returnMessage(headerLength + 12), returnMessage(headerLength + 13))
-                engineData.alTempLimit = SignedIntConversion(returnMessage(headerLength + 14), returnMessage(headerLength + 15))
-                engineData.alTempType = returnMessage(headerLength + 16)
+                engineData.alTempLimit = SignedIntConversion(returnMessage(headerLength + 15), returnMessage(headerLength + 16))
+                engineData.alTempType = returnMessage(headerLength + 14)
                 ' The anti-lag tables run from index 107 to 154, inside the 160-byte reply.
                 headerLength += 17
                 Dim k As Integer
