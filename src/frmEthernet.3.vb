@@ -519,7 +519,7 @@ Partial Module frmEthernet
 			dataChangedFlag = True
 			
 			numBytes = CType(maxindex - minIndex + 1 + 4, UShort)
-			ReDim sendBuffer(numBytes + 6)
+			ReDim sendBuffer(numBytes + 5)
 			writeSuccess = False
 			sendBuffer(0) = 80
 			sendBuffer(1) = 69
