@@ -117,9 +117,8 @@ Partial Module frmEthernet
 		' Offset 62 carries the same flag already written at offset 42.
 		txArray(i1 + 62) = engineData.fuelCompStartingEnable
 		txArray(i1 + 63) = HighByteSI(engineData.barometerLoadMax)
-		' CUShort throws OverflowException for a negative barometerLoadMax, so only 0 to 65535
-		' gets past this line, even though its high byte goes through HighByteSI.
-		txArray(i1 + 64) = LowByteUI(CUShort(engineData.barometerLoadMax))
+		' The low byte goes through LowbyteSI, the same signed handling as its high byte.
+		txArray(i1 + 64) = LowbyteSI(engineData.barometerLoadMax)
 		txArray(i1 + 65) = HighByteUI(engineData.barometerRpmMax)
 		txArray(i1 + 66) = LowByteUI(engineData.barometerRpmMax)
 		txArray(i1 + 67) = HighByteUI(engineData.barometerDelayTime)
