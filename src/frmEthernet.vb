@@ -15,6 +15,8 @@ Partial Module frmEthernet
 
         Try
             myIpEndPoint = New System.Net.IPEndPoint(System.Net.IPAddress.Any, 54322)
+            sendingUdpClient.Close()
+            receivingUdpClient.Close()
             ' Commands go from local port 54321 to remote port 54321. Replies are read only on
             ' 54322.
             sendingUdpClient = New System.Net.Sockets.UdpClient(54321)
@@ -141,9 +143,9 @@ Partial Module frmEthernet
                 End If
 
             Case 2
-                frmMain.UpdateStatusBar()
                 bootLoadModeFlag = True
                 ecuOnline = False
+                frmMain.UpdateStatusBar()
                 frmMain.myMsgBox("ECU found! (Bootload Mode)", myMsgBoxType.Ok)
 
             Case 3
@@ -490,10 +492,11 @@ Partial Module frmEthernet
             ' a reply. 0 means offline and nothing was sent.
             If ReceivedBytes.Length = 6 Then
                 SaveEcuData = CLng(ReceivedBytes(4) * 256 + ReceivedBytes(5))
+                ' Codes from 4096 up are save errors (SaveToEcu), so the changes stay flagged.
+                If SaveEcuData < 4096 Then dataChangedFlag = False
             Else
                 SaveEcuData = 100000
             End If
-            dataChangedFlag = False
         Else
             SaveEcuData = 0
         End If
