@@ -184,14 +184,17 @@ Partial Module frmEthernet
         commandBlock(4) = 0
 
         If ecuOnline Then
-            sendingUdpClient.Send(commandBlock, commandBlock.Length)
             Try
+                sendingUdpClient.Send(commandBlock, commandBlock.Length)
                 dataBuffer = receivingUdpClient.Receive(myIpEndPoint)
                 success = True
             Catch
                 dataBuffer = blankBuffer
                 success = False
             End Try
+            If success = True AndAlso dataBuffer.Length < 4 + 2 * (UBound(dataExpander) + 1) Then
+                success = False
+            End If
             If success = True Then
                 counter = 4
                 For index = 0 To UBound(dataExpander)
