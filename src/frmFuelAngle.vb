@@ -203,6 +203,8 @@ Public Class frmFuelAngle
         Dim w, h, scaleFactor As Single
         w = Me.ClientSize.Width - 30
 
+        dataGrid.Location = New Point(10, 10)
+
         ' -- Fuel Angle Grid --
         myGrid1.Location = New Point(leftPos, dataGrid.Bottom + 10)
         myGrid1.Width = CInt(w)
@@ -215,8 +217,6 @@ Public Class frmFuelAngle
         For a = 0 To myGrid1.ColumnCount - 1
             myGrid1.Columns(a).Width = CInt(F)
         Next
-
-        dataGrid.Location = New Point(10, 10)
     End Sub
 
     Public Sub SaveFormPosition()
