@@ -25,6 +25,7 @@ Public Class frmGetPassword
         Dim size As System.Drawing.SizeF
         g = CreateGraphics()
         size = g.MeasureString(frmGlobal.getPasswordText, Label1.Font)
+        g.Dispose()
 
         TextBox1.Text = ""
 
