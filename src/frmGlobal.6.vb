@@ -19,7 +19,7 @@ Partial Module frmGlobal
             Case LOAD_TYPE_MAP
                 arrayData.loadFormat = "F2"
                 For i = 0 To arrayData.loadPoints
-                    arrayData.loadLabels(arrayData.loadPoints - i) = EcuUnitsToPressure(arrayData.loadArray(i)).ToString("F1")
+                    arrayData.loadLabels(arrayData.loadPoints - i) = EcuUnitsToPressure(arrayData.loadArray(i)).ToString("F2")
                 Next
             Case LOAD_TYPE_MAF
                 arrayData.loadFormat = "F2"
