@@ -226,7 +226,7 @@ Partial Module frmGlobal
                     ' Bit mask 2^index. Index 0 to 7 gives 1 to 128, which fits in a Byte.
                     localBit = Math.Pow(2, index)
                     If (realTimeData.p2InjectorStatus And localBit) Then
-                        fuelStatusString = "Injector " + CStr(index + 1) + " Over Current" + ControlChars.CrLf
+                        fuelStatusString = fuelStatusString + "Injector " + CStr(index + 1) + " Over Current" + ControlChars.CrLf
                         fuelStatusBackColor = backColorDataError
                         fuelStatusForeColor = foreColorDataError
                     End If
