@@ -262,8 +262,6 @@ Partial Module frmGlobal
         Else
             checkForRandom2Sync = False
         End If
-        
-        checkForRandom2Sync = False
     End Function
 
     ''' <summary>
