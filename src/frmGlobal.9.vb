@@ -611,6 +611,8 @@ Partial Module frmGlobal
             Case Else
                 realTimeData.map.unit = " TBD"
                 realTimeData.map.format = "F0"
+                realTimeData.barometer.unit = " TBD"
+                realTimeData.barometer.format = "F0"
         End Select
 
     End Sub
