@@ -66,7 +66,7 @@ Partial Module frmGlobal
 				.coils(i) = False
 			Next 
 		End With
-		myFeatures(MY_FEATURES_INDEX_SP).showInjectors = False
+		myFeatures(MY_FEATURES_INDEX_SP_COIL_ONLY).showInjectors = False
 	End Sub
 	'PELRILIN LOCAL CHANNEL
 	
