@@ -401,6 +401,7 @@ Public Class frmGradient
                 topMargin = (Me.ClientSize.Height - 20) / 4
                 xWidth = 35
                 For i = 0 To 3
+                    myGradientBrush.Dispose()
                     myGradientBrush = New Drawing2D.LinearGradientBrush(New Point(10, 10), New Point(10, 10 + topMargin), myGradientColor(i).rgb, myGradientColor(i + 1).rgb)
                     e.Graphics.FillRectangle(myGradientBrush, 10, topMargin * i + 10, xWidth, topMargin)
 
@@ -414,6 +415,8 @@ Public Class frmGradient
                 stringSize = e.Graphics.MeasureString(str, Me.Font)
                 e.Graphics.DrawString(str, Me.Font, Brushes.Black, xWidth + stringSize.Width / 2, topMargin * 4 - 1)
             End If
+            myPen.Dispose()
+            myGradientBrush.Dispose()
         End If
     End Sub
 
@@ -517,9 +520,9 @@ Public Class frmGradient
                     Try
                         ' The text is converted to Single implicitly. A field that does not
                         ' convert stores 0 instead of failing the row.
-                        rawData.data(colIndex, rowIndex) = CSVstring(arrayOfIndicies(colIndex))
+                        rawData.data(colIndex, rawData.points + 1) = CSVstring(arrayOfIndicies(colIndex))
                     Catch
-                        rawData.data(colIndex, rowIndex) = 0
+                        rawData.data(colIndex, rawData.points + 1) = 0
                     End Try
                 Next colIndex
                 ' points ends as the number of accepted rows minus one, and stays -1 when none are
@@ -548,6 +551,7 @@ Public Class frmGradient
         Else
             myColor = myGradient.tracerColor
         End If
+        myColorChooser.Dispose()
         ' Only a changed colour is written back, and Cancel keeps the current one.
         If myColor <> myGradient.tracerColor Then
             myGradient.tracerColor = myColor
@@ -561,7 +565,7 @@ Public Class frmGradient
         Dim lamL, lamH As Integer
         Dim rpmArray(), loadArray(), lambdaArray(), targetLambdaArray(), stfArray() As Single
         Dim lambdaIndex As Integer = -1
-        Dim mapIndex As Integer
+        Dim mapIndex As Integer = -1
         Dim tpsIndex As Integer = -1
         Dim lambdaMeasuredIndex As Integer = -1
         Dim maffactorIndex As Integer = -1
@@ -610,17 +614,17 @@ Public Class frmGradient
             msg = msg & "STF " & CStr(stfIndex) & vbCrLf
             validFile = False
 
-            ' Each required column must sit at field index 1 or above. A column found at index 0
+            ' Each required column must have been found at some field index. An index of -1
             ' counts as missing.
-            If lambdaIndex > 0 And lambdaMeasuredIndex > 0 And stfIndex > 0 And lambdaTargetIndex > 0 Then
+            If lambdaIndex >= 0 And lambdaMeasuredIndex >= 0 And stfIndex >= 0 And lambdaTargetIndex >= 0 Then
 
                 Select Case engineData.loadType
                     Case LOAD_TYPE_TPS
-                        If tpsIndex > 0 Then validFile = True
+                        If tpsIndex >= 0 Then validFile = True
                     Case LOAD_TYPE_MAP
-                        If mapIndex > 0 Then validFile = True
+                        If mapIndex >= 0 Then validFile = True
                     Case LOAD_TYPE_MAF
-                        If maffactorIndex > 0 Then validFile = True
+                        If maffactorIndex >= 0 Then validFile = True
                 End Select
             End If
             If validFile = True Then
