@@ -479,6 +479,7 @@ Public Class frmInputDiagnostics
             grid.Item(3, 24).Value = CStr(realTimeData.maf.cal.ToString("F2") + " (g/sec)")
         ElseIf engineData.mafSensorChannel = MAF_CHANNEL_NONE Then
             grid.Item(2, 24).Value = ""
+            grid.Item(3, 24).Value = ""
         Else
             ' An analog MAF input is divided by 1000 for volts, so 2500 shows as 2.5 (V).
             grid.Item(2, 24).Value = CStr((realTimeData.mafInput / 1000).ToString("F1") + " (V)")
