@@ -440,6 +440,8 @@ Public Class frmKnock
             cf = New Font(tc.Font, FontStyle.Regular)
             e.Graphics.DrawString(TabNames, cf, Brushes.Black, rec, sf)
         End If
+        cf.Dispose()
+        sf.Dispose()
     End Sub
 
 
