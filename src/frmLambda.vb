@@ -359,8 +359,10 @@ Public Class frmLambda
         ' change coolant temps to metric if needed
         If engineData.systemTempType = 0 Then
             myLabel(13).Text = "Min Coolant Temperature (" & myDegChar & "F)"
+            myLabel(14).Text = "Min Coolant Temperature (" & myDegChar & "F)"
         Else
             myLabel(13).Text = "Min Coolant Temperature (" & myDegChar & "C)"
+            myLabel(14).Text = "Min Coolant Temperature (" & myDegChar & "C)"
         End If
 
         ' change load labels
@@ -747,6 +749,8 @@ Public Class frmLambda
             zb = Math.Pow(2, i)
             If (zb And engineData.lambda2InjectorMapping) <> 0 Then
                 injectorMappingCheckBox(i).Checked = True
+            Else
+                injectorMappingCheckBox(i).Checked = False
             End If
         Next
         setupFlag = checkbox
