@@ -43,7 +43,9 @@ Public Class frmLambdaArray
         ' reading bottom to top.
         e.Graphics.TranslateTransform(0, TextExtent.Width)
         e.Graphics.RotateTransform(-90)
-        e.Graphics.DrawString(labelString, Label1.Font, New SolidBrush(Me.ForeColor), 0, 0)
+        Using textBrush As New SolidBrush(Me.ForeColor)
+            e.Graphics.DrawString(labelString, Label1.Font, textBrush, 0, 0)
+        End Using
 
     End Sub
 
@@ -325,6 +327,7 @@ Public Class frmLambdaArray
                 success = frmEthernet.ReadAfrCorrectionArray
                 If success Then
                     LoadData()
+                    updateCursor(True)
                 End If
             End If
         End If
@@ -335,6 +338,8 @@ Public Class frmLambdaArray
             Dim answer As myMsgBoxAnswer
             answer = frmMain.myMsgBox("Are you sure you want to " & vbCrLf & " apply the Long Term Factors " & vbCrLf & " to the base fuel table?", myMsgBoxType.YesNo)
             If answer = myMsgBoxAnswer.Yes Then
+                Dim savedCal As Array = DirectCast(arrayData.fuel.cal.Clone(), Array)
+                Dim savedRaw As Array = DirectCast(arrayData.fuel.raw.Clone(), Array)
                 For row As Integer = selectedRowMin To selectedRowMax
                     For col As Integer = selectedColMin To selectedColMax
                         ' This uses the same scaling as the display, divided by 100 to give a
@@ -363,7 +368,11 @@ Public Class frmLambdaArray
                                 End If
                             End If
                         End If
+                    Else
+                        RestoreFuelTable(savedCal, savedRaw)
                     End If
+                Else
+                    RestoreFuelTable(savedCal, savedRaw)
                 End If
             End If
         Else
@@ -377,6 +386,8 @@ Public Class frmLambdaArray
         Dim answer As myMsgBoxAnswer
         answer = frmMain.myMsgBox("Are you sure you want to " & vbCrLf & " apply the Long Term Factors " & vbCrLf & " to the base fuel table?", myMsgBoxType.YesNo)
         If answer = myMsgBoxAnswer.Yes Then
+            Dim savedCal As Array = DirectCast(arrayData.fuel.cal.Clone(), Array)
+            Dim savedRaw As Array = DirectCast(arrayData.fuel.raw.Clone(), Array)
             For row As Integer = 0 To arrayData.loadPoints
                 For col As Integer = 0 To arrayData.rpmPoints
                     arrayData.fuel.cal(col, row) = arrayData.fuel.cal(col, row) * ((1000 + arrayData.lambdaCorrectionArray(col, row) * 2) / 10) / 100
@@ -404,10 +415,19 @@ Public Class frmLambdaArray
                             End If
                         End If
                     End If
+                Else
+                    RestoreFuelTable(savedCal, savedRaw)
                 End If
+            Else
+                RestoreFuelTable(savedCal, savedRaw)
             End If
         End If
 
+    End Sub
+
+    Private Sub RestoreFuelTable(ByVal savedCal As Array, ByVal savedRaw As Array)
+        Array.Copy(savedCal, arrayData.fuel.cal, savedCal.Length)
+        Array.Copy(savedRaw, arrayData.fuel.raw, savedRaw.Length)
     End Sub
     Public Sub updateCursor(Optional ByVal forceUpdataFlag As Boolean = False)
         Dim updateFlag As Boolean
@@ -651,6 +671,7 @@ Public Class frmLambdaArray
         ' The flag array is written and the grid reloaded even when nothing was selected.
         Call frmEthernet.WriteLambdaCorrectionFlagArray()
         LoadData()
+        updateCursor(True)
     End Sub
 
     Private selectedRowMax, selectedRowMin, selectedColMax, selectedColMin As Integer
