@@ -286,7 +286,7 @@ Public Class frmLaunchControl
             channelCombo(1).Location = New Point(channelLabel(1).Left, channelLabel(1).Bottom + 10)
             channelCheck(1).Location = New Point(channelCombo(1).Right - 50, 19)
             channelValueLabel(1).Location = New Point(channelCombo(1).Left, channelCombo(1).Bottom + 10)
-            channelValueText(1).Location = New Point(channelValueLabel(1).Right - channelValueText(1).Width, (channelValueLabel(1).Top - LabelToTextBoxOffset))
+            channelValueText(1).Location = New Point(channelCombo(1).Right - channelValueText(1).Width, (channelValueLabel(1).Top - LabelToTextBoxOffset))
 
             afFrame.Height = afButton(0).Bottom + 10
 
@@ -738,24 +738,27 @@ Public Class frmLaunchControl
         End If
         Select Case gridNumber
             Case GRID_TIME_LC
-                ' Text that CSng cannot convert throws, and the cell falls back to the stored
-                ' value for its column. The edit then has no effect on that column.
+                ' Text that CSng cannot convert throws. The tables are then reloaded from the
+                ' stored values and nothing is written.
                 Try
                     cellValue = CSng(tmpGrid(e.ColumnIndex, e.RowIndex).Value)
                 Catch
-                    cellValue = EcuUnitsToTime(CUShort(engineData.lcTimeArray(e.ColumnIndex)))
+                    loadData()
+                    Exit Sub
                 End Try
             Case GRID_REV_LIMIT_LC
                 Try
                     cellValue = CSng(tmpGrid(e.ColumnIndex, e.RowIndex).Value)
                 Catch
-                    cellValue = engineData.lcRevLimitRpmArray(e.ColumnIndex)
+                    loadData()
+                    Exit Sub
                 End Try
             Case GRID_IGN_LC
                 Try
                     cellValue = CSng(tmpGrid(e.ColumnIndex, e.RowIndex).Value)
                 Catch
-                    cellValue = EcuUnitsToAngle(engineData.lcIgnitionCompArray(e.ColumnIndex))
+                    loadData()
+                    Exit Sub
                 End Try
             Case Else
                 MsgBox("unknown")
