@@ -101,7 +101,6 @@ Public Class frmLoad
         Dim eraseFlag As Boolean
 
         fileType = verifyFileType()
-        fileType = FILE_OK
 
         If (fileType = FILE_OK) Or superUserFlag Then
             frmMain.CheckDataChanged()
@@ -246,7 +245,6 @@ Public Class frmLoad
         Dim loadCode As Boolean
 
         fileType = verifyFileType()
-        fileType = FILE_OK
 
         If (fileType = FILE_OK) Or superUserFlag Then
             answer = frmMain.myMsgBox("All tuning data will be erased! Be sure to save your tuning file to the PC before continuing." & vbCrLf & "Proceed with Update?", myMsgBoxType.YesNo)
