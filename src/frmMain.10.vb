@@ -142,14 +142,13 @@ Partial Public Class frmMain
                             myWriter.Write(arrayData.desiredLambda.raw(i, j))
                         Next j
                     Next i
+
+                    For i = 0 To UBound(arrayData.lambdaCorrectionFlagArray, 1)
+                        For j = 0 To UBound(arrayData.lambdaCorrectionFlagArray, 2)
+                            myWriter.Write(arrayData.lambdaCorrectionFlagArray(i, j))
+                        Next j
+                    Next i
                 End If
-
-
-                For i = 0 To UBound(arrayData.lambdaCorrectionFlagArray, 1)
-                    For j = 0 To UBound(arrayData.lambdaCorrectionFlagArray, 2)
-                        myWriter.Write(arrayData.lambdaCorrectionFlagArray(i, j))
-                    Next j
-                Next i
 
 
                 'Write out some common engine setup data
