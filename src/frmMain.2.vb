@@ -378,7 +378,7 @@ Partial Public Class frmMain
             If dataOK Then dataOK = frmEthernet.WriteCompB(1)
 
             'speed run hack
-            frmEthernet.DataAcqErase()
+            If dataOK Then frmEthernet.DataAcqErase()
         End If
 
         'THis thing has problems with the clock
