@@ -42,9 +42,9 @@ Partial Public Class frmMain
             ecuOnline = False
         End If
 
-        ' This test has no ecuOnline gate, so the box appears on every call while bit &H8 of
-        ' systemStatus2 stays set.
-        If ((realTimeData.systemStatus2 And &H8) <> 0) Then
+        ' This test is gated on ecuOnline, so the box appears once and not again while ecuOnline
+        ' stays False.
+        If ((realTimeData.systemStatus2 And &H8) <> 0) And ecuOnline Then
             myMsgBox("Firmware Failure: Stack Overflow", myMsgBoxType.Critical)
             ecuOnline = False
         End If
@@ -531,30 +531,35 @@ Partial Public Class frmMain
                 ToolStripAddSubText.Tag = 1
                 ToolStripMultDivideText.Tag = 1
                 ToolStripAfrText.Visible = False
+                ToolStripAfrLabel.Visible = False
             Case 2
                 ToolStripAddSubText.Text = AddSubFactor(2).ToString("F2")
                 ToolStripMultDivideText.Text = MultDivideFactor(2).ToString("F2")
                 ToolStripAddSubText.Tag = 2
                 ToolStripMultDivideText.Tag = 2
                 ToolStripAfrText.Visible = False
+                ToolStripAfrLabel.Visible = False
             Case 9
                 ToolStripAddSubText.Text = AddSubFactor(3).ToString("F2")
                 ToolStripMultDivideText.Text = MultDivideFactor(3).ToString("F2")
                 ToolStripAddSubText.Tag = 3
                 ToolStripMultDivideText.Tag = 3
                 ToolStripAfrText.Visible = False
+                ToolStripAfrLabel.Visible = False
             Case 15
                 ToolStripAddSubText.Text = AddSubFactor(5).ToString("F2")
                 ToolStripMultDivideText.Text = MultDivideFactor(5).ToString("F2")
                 ToolStripAddSubText.Tag = 5
                 ToolStripMultDivideText.Tag = 5
                 ToolStripAfrText.Visible = False
+                ToolStripAfrLabel.Visible = False
             Case Else
                 ToolStripAddSubText.Text = AddSubFactor(6).ToString("F2")
                 ToolStripMultDivideText.Text = MultDivideFactor(6).ToString("F2")
                 ToolStripAddSubText.Tag = 6
                 ToolStripMultDivideText.Tag = 6
                 ToolStripAfrText.Visible = False
+                ToolStripAfrLabel.Visible = False
         End Select
     End Sub
 
