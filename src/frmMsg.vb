@@ -79,6 +79,7 @@ Public Class frmMsg
         Label1.Font = System.Drawing.SystemFonts.MessageBoxFont
         Label1.Text = myMessageString
         stringSize = g.MeasureString(myMessageString, Label1.Font)
+        g.Dispose()
         spacing = 20                                        'Space between the message in the buttons
         buttonSpacer = 10                                   'Space between buttons
         ' Three buttons need two gaps plus a margin each side, e.g. 3*75 + 2*20 + 2*10 = 285.
