@@ -1,6 +1,7 @@
 Public Class frmNotes
     Private windowNumber As Integer
     Private setupFlag As Boolean
+    Private notesFont As Font
     ''' <summary>
     ''' Enter in this box commits the note as well as losing focus.
     ''' </summary>
@@ -98,9 +99,10 @@ Public Class frmNotes
         notesLabel.Text = "Enter ECU Notes (64 char max)"
         ' The stored note is padded with spaces to 64 characters, so it is trimmed for editing.
         notesText.Text = Trim(arrayData.infoString)
-        notesLabel.Font = New Font("Arial", fontSize8, FontStyle.Regular)
+        If notesFont Is Nothing Then notesFont = New Font("Arial", fontSize8, FontStyle.Regular)
+        notesLabel.Font = notesFont
         notesLabel.Location = New Point(10, 10)
-        notesText.Font = New Font("Arial", fontSize8, FontStyle.Regular)
+        notesText.Font = notesFont
         notesText.Location = New Point(10, 30)
         notesText.Width = Me.ClientSize.Width - 20
     End Sub
