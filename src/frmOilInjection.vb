@@ -535,6 +535,7 @@ Public Class frmOilInjection
         End If
         Select Case index
             Case 1    ' rpm row
+                If newValue < 0 Then newValue = 0
                 myValue = Math.Round(newValue)
                 ' Only cell edits ask for this check. Auto-fill and interpolation pass false
                 ' because they produce ascending values themselves.
