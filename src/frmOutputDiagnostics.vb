@@ -152,7 +152,7 @@ Public Class frmOutputDiagnostics
         If frmGlobal.ignitionOnlyFlag Then
             myFrame(0).Visible = False
         Else
-            myFrame(1).Visible = True
+            myFrame(0).Visible = True
         End If
 
     End Sub
@@ -587,7 +587,7 @@ Public Class frmOutputDiagnostics
             Timer1.Interval = frmGlobal.diagnosticDigitalOutputOnTime * 10
         End If
         Timer1.Enabled = True
-        updateRepeatTask()
+        Timer2.Enabled = False
 
     End Sub
 
@@ -957,8 +957,8 @@ Public Class frmOutputDiagnostics
 
         'now set the final digital output states
         For index As Integer = 0 To UBound(digitalOutputbutton)
-            digitalOutputbutton(index).Enabled = myButtonArrayDigitalOut(index).isAvalible
-            digitalOutputCheck(index).Enabled = myButtonArrayDigitalOut(index).isAvalible
+            digitalOutputbutton(index).Enabled = myButtonArrayDigitalOut(index).isAvalible And myButtonArrayDigitalOut(index).flag1
+            digitalOutputCheck(index).Enabled = myButtonArrayDigitalOut(index).isAvalible And myButtonArrayDigitalOut(index).flag2
         Next
 
         ' updateRequest is assigned only in this branch and is otherwise False, so a write happens
@@ -977,6 +977,7 @@ Public Class frmOutputDiagnostics
         If updateRequest = True Then
             frmEthernet.WriteDiagnosticOutputs()
         End If
+        ResumeLayout()
 
     End Sub
 
@@ -1122,6 +1123,7 @@ Public Class frmOutputDiagnostics
         End If
 
         frmEthernet.WriteDiagnosticOutputs()
+        setEnable()
     End Sub
 
     ''' <summary>
