@@ -623,6 +623,9 @@ Public Class frmPeakAndHold
         Dim intData1 As UInt16
         Dim intData2 As UInt16
 
+        ReDim injectorCurrent(2000)
+        ReDim injectorTime(2000)
+
         'the array passed to the PC has extra high bytes with invalid data.
         'These are 255 (0XFF) high and low.  Remove these elements and reality check the data.
         For i = 0 To UBound(injectorCurrent) * 4 Step 4
@@ -644,10 +647,10 @@ Public Class frmPeakAndHold
         Next i
         'change the size of the array to be reallity checked
         If Not goodData Then
-            ' The arrays keep this shorter length. The next call therefore walks only that many
-            ' samples, and LoadGraphicsData sizes every graph array from it.
-            ReDim Preserve injectorCurrent(j - 1)
-            ReDim Preserve injectorTime(j - 1)
+            ' The arrays keep this shorter length until the next call restores the full size, and
+            ' LoadGraphicsData sizes every graph array from it.
+            ReDim Preserve injectorCurrent(Math.Max(j - 1, 0))
+            ReDim Preserve injectorTime(Math.Max(j - 1, 0))
         End If
 
     End Sub
@@ -675,7 +678,7 @@ Public Class frmPeakAndHold
         'Also set the maximum and minumum of the (vertical); assume y(i) can't be lower than 0
         graphData.yMax = graphData.yRaw(graphData.indexMin)
         graphData.yMin = graphData.yMax
-        For i = graphData.indexMin To (graphData.indexMax - 1)
+        For i = graphData.indexMin To graphData.indexMax
             If graphData.yRaw(i) > graphData.yMax Then
                 graphData.yMax = graphData.yRaw(i)
             End If
@@ -701,6 +704,7 @@ Public Class frmPeakAndHold
         ' range of 0.3 to 3.6 A becomes 0 to 4.
         graphData.yMax = CSng(Math.Ceiling(graphData.yMax))
         graphData.yMin = CSng(Math.Floor(graphData.yMin))
+        If graphData.yMin = graphData.yMax Then graphData.yMax = graphData.yMin + 1
     End Sub '[FindMaxMin]
 
     Private Sub ScalePlot()
