@@ -471,7 +471,7 @@ Partial Public Class frmPwm
                 value = CType(xGrid.Item(0, e.RowIndex).Value, System.Single)
             Catch
                 ' If the cell text cannot be converted, the stored axis entry is used instead.
-                value = engineData.pwm(myIndex).xArray(e.RowIndex)
+                value = CSng(decodeEcuData(engineData.pwm(myIndex).xArray(e.RowIndex), engineData.pwm(myIndex).xType))
             End Try
 
             dataType = engineData.pwm(myIndex).xType
@@ -505,7 +505,7 @@ Partial Public Class frmPwm
             Try
                 value = CType(yGrid.Item(e.ColumnIndex, 0).Value, Single)
             Catch
-                value = engineData.pwm(myIndex).yArray(e.ColumnIndex)
+                value = CSng(decodeEcuData(engineData.pwm(myIndex).yArray(e.ColumnIndex), engineData.pwm(myIndex).yType))
             End Try
 
             dataType = engineData.pwm(myIndex).yType
