@@ -56,11 +56,11 @@ Partial Public Class frmPwm
                 If value > 300.0! Then value = 300.0
                 ecuValue = TemperatureToEcuUnits(value)
             Case PWM_TYPE_MAP
-                If value < -3000.0! Then value = 3000.0!
+                If value < -3000.0! Then value = -3000.0!
                 If value > 3000.0! Then value = 3000.0!
                 ecuValue = PressureToEcuUnits(value)
             Case PWM_TYPE_BAROMETER
-                If value < -3000.0! Then value = 3000.0!
+                If value < -3000.0! Then value = -3000.0!
                 If value > 3000.0! Then value = 3000.0!
                 ecuValue = PressureToEcuUnits(value)
             Case PWM_TYPE_TRACTION_CONTROL_IGNITION
