@@ -28,7 +28,7 @@ Partial Public Class frmPwm
                     i16 = frmGlobal.VoltsToEcuUnits(pwm, 5.0) ' units in volts * 100
 
                 Case frmGlobal.PWM_CLOSED_LOOP_TYPE_ANALOG_8
-                    i16 = frmGlobal.VoltsToEcuUnits(pwm, 5.0) ' units in volts * 100
+                    i16 = frmGlobal.VoltsToEcuUnits(pwm, 22.0) ' units in volts * 100
 
                 Case frmGlobal.PWM_CLOSED_LOOP_TYPE_WATER To frmGlobal.PWM_CLOSED_LOOP_TYPE_AIR
                     If deadBandFlag = True Then
@@ -400,7 +400,10 @@ Partial Public Class frmPwm
 		Dim rec As Rectangle
 
 		' Tab headers are not drawn while setupFlag is set.
-		If setupFlag = True Then Exit Sub
+		If setupFlag = True Then
+			sf.Dispose()
+			Exit Sub
+		End If
 
 		tc = CType(sender, TabControl)
 
@@ -417,5 +420,7 @@ Partial Public Class frmPwm
             drawFont = New Font(tc.Font, FontStyle.Regular)
             e.Graphics.DrawString(title, drawFont, Brushes.Black, rec, sf)
         End If
+        drawFont.Dispose()
+        sf.Dispose()
     End Sub
 End Class
