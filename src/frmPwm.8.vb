@@ -126,7 +126,11 @@ Partial Public Class frmPwm
                     ' data, so a bad entry rewrites the old value.
                     value = CSng(.Item(e.ColumnIndex, e.RowIndex).Value)
                 Catch
-                    value = EcuUnitsToClosedLoopPwmByte(engineData.pwm(myIndex).array(e.ColumnIndex, e.RowIndex), False)
+                    If gridIndex = 0 Then
+                        value = EcuUnitsToClosedLoopPwmByte(engineData.pwm(myIndex).feedForwardPwmArray(e.ColumnIndex), True)
+                    Else
+                        value = EcuUnitsToClosedLoopPwmByte(engineData.pwm(myIndex).feedForwardRefArray(e.ColumnIndex), False)
+                    End If
                 End Try
                 For row As Int32 = selectedRowMin To selectedRowMax
                     For col As Int32 = selectedColMin To selectedColMax
