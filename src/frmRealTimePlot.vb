@@ -174,6 +174,7 @@ Public Class frmRealTimePlot
         ' to the right of each line.
         e.Graphics.DrawLine(myPen, 150, Me.ClientRectangle.Top, 150, graphData.windowTop(3) + graphData.windowHeight(3))
         e.Graphics.DrawLine(myPen, 200, Me.ClientRectangle.Top, 200, graphData.windowTop(3) + graphData.windowHeight(3))
+        myPen.Dispose()
 
     End Sub
 
@@ -494,6 +495,8 @@ Public Class frmRealTimePlot
 
                 graphData.xMax = maxDataLength
                 graphData.indexMax = maxDataLength
+                If currentDataIndex > maxDataLength Then currentDataIndex = maxDataLength
+                If graphData.indexEnd > maxDataLength Then graphData.indexEnd = maxDataLength
                 fillingBufferFlag = True
             End If
         End If
@@ -1034,7 +1037,7 @@ Public Class frmRealTimePlot
                 graphData.yMin(i) = graphData.yMax(i) - 1
                 minText(i).Text = graphData.yMin(i)
 
-                minText(i).Text = graphData.yMin(i).ToString(channelFormat(i))
+                minText(i).Text = graphData.yMin(i).ToString(channelFormat(channelCombo(i).SelectedIndex))
             End If
         Next
 
