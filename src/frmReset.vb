@@ -52,7 +52,7 @@ Public Class frmReset
         Button1.Width = Button2.Width
         Button3.Width = Button2.Width
         Button4.Width = Button2.Width
-        Button4.Width = Button2.Width
+        Button5.Width = Button2.Width
         Button6.Width = Button2.Width
 
         WarningLabel.Font = New Drawing.Font("Arial", fontSize10, FontStyle.Bold)
@@ -354,8 +354,14 @@ Public Class frmReset
             answer = frmMain.myMsgBox("Are you sure you want to format? All data will be erased.", myMsgBoxType.YesNo)
             If answer = myMsgBoxAnswer.Yes Then
                 returnValue = frmEthernet.DataAcqBulkErase()
+                If returnValue Then
+                    dumpLabel.Text = "Please Open the Data Acquisition Window and wait for format"
+                Else
+                    dumpLabel.Text = "Format error!"
+                End If
+            Else
+                dumpLabel.Text = "Command aborted!"
             End If
-            dumpLabel.Text = "Please Open the Data Acquisition Window and wait for format"
         Else
             frmMain.myMsgBox("ECU must be online!", myMsgBoxType.Ok)
         End If
