@@ -140,6 +140,7 @@ Public Class frmSecondaryTables
          copyButton(i).Width() = newWidth
       Next
 
+      setupFlag = False
       moveWindow()
       setupEnables()
    End Sub
