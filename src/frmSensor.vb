@@ -3129,7 +3129,7 @@ Public Class frmSensor
             errorCount += CByte(1)
         End If
 
-        frmGlobal.pickThermistorResistance(frmGlobal.engineData.user1TempSensorType, 3)
+        frmGlobal.pickThermistorResistance(frmGlobal.engineData.user1TempSensorType, 2)
         retCode = frmGlobal.ComputeTemperatureArray(frmGlobal.engineData.user1TempSensorType, 2)
         If retCode Then
             frmEthernet.WriteTemperatureArray(2)
