@@ -7,7 +7,7 @@ Public Class frmSensor2
     Private setupFlag As Boolean = True
 
     ' Keep track of which grid got focus last so right click works
-    Dim gridWithFocus As Byte
+    Dim gridWithFocus As Byte = GRID_NONE
     Const GRID_NONE As Integer = 255
     Const GRID_MAF As Integer = 0
     Const GRID_VOLT As Integer = 1
@@ -266,9 +266,9 @@ Public Class frmSensor2
                     editValue = tmpGrid.Item(e.ColumnIndex, e.RowIndex).Value
                 Catch
                     If myChannelFlag Then
-                        editValue = frmGlobal.engineData.mafSensorVoltageCal(e.RowIndex) / 2
+                        editValue = frmGlobal.engineData.mafSensorVoltageCal(e.ColumnIndex) / 2
                     Else
-                        editValue = frmGlobal.EcuUnitsToVolts(frmGlobal.engineData.mafSensorVoltageCal(e.RowIndex))
+                        editValue = frmGlobal.EcuUnitsToVolts(frmGlobal.engineData.mafSensorVoltageCal(e.ColumnIndex))
                     End If
                 End Try
 
@@ -276,7 +276,7 @@ Public Class frmSensor2
                 Try
                     editValue = tmpGrid.Item(e.ColumnIndex, e.RowIndex).Value
                 Catch
-                    editValue = frmGlobal.EcuUnitsToGramsPerSec(frmGlobal.engineData.mafSensorGramsPerSecCal(e.RowIndex))
+                    editValue = frmGlobal.EcuUnitsToGramsPerSec(frmGlobal.engineData.mafSensorGramsPerSecCal(e.ColumnIndex))
                 End Try
 
             Case Else
