@@ -157,6 +157,7 @@ Public Class frmSensor3
         End Select
         If MapMax <> frmGlobal.engineData.barometerLoadMax Then
             frmGlobal.engineData.barometerLoadMax = MapMax
+            frmEthernet.WriteSetupBlock()
         End If
 
         updateValues()
