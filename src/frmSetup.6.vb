@@ -362,6 +362,7 @@ Partial Public Class frmSetup
             For k = 0 To UBound(pulse2SyncChannelArray)
                 .Items.Add(pulse2SyncChannelArray(k))
             Next k
+            RemoveHandler .SelectedIndexChanged, AddressOf p2sChannelSelectedIndexChanged
             .SelectedIndex = engineData.pulse2syncChannel
             ' The handler is attached only after SelectedIndex is set from engineData, so loading
             ' the stored channel does not run it.
@@ -378,6 +379,7 @@ Partial Public Class frmSetup
                 .Tag = k
                 ' Every box gets the same LostFocus handler. The index stored in Tag is the only
                 ' thing telling the boxes apart.
+                RemoveHandler .LostFocus, AddressOf p2sTextBoxLostFocus
                 AddHandler .LostFocus, AddressOf p2sTextBoxLostFocus
             End With
         Next
@@ -484,7 +486,7 @@ Partial Public Class frmSetup
                 p2sTextBox(2).Visible = True
                 p2sLabel(3).Visible = True
             Else
-                If (engineData.syncSensorType = 0) Then
+                If (engineData.syncSensorType = 0) Or (engineData.syncSensorType = 3) Then
                     syncToothText.Visible = False
                     syncToothLabel.Visible = False
                     p2sTextBox(2).Visible = False
@@ -577,10 +579,13 @@ Partial Public Class frmSetup
         If e.State = DrawItemState.Selected Then
             Dim f As New Font(tc.Font, FontStyle.Bold)
             e.Graphics.DrawString(s, f, Brushes.Black, r, sf)
+            f.Dispose()
         Else  ' Not selected, simpley draw with default font & color
             Dim f As New Font(tc.Font, FontStyle.Regular)
             e.Graphics.DrawString(s, f, Brushes.Black, r, sf)
+            f.Dispose()
         End If
+        sf.Dispose()
 
     End Sub
 
