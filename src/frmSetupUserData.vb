@@ -141,7 +141,7 @@ Public Class frmSetupUserData
             analogCalButton(0).Visible = True
             analogCalButton(1).Visible = True
             analogCalButton(5).Visible = True
-            analogCalButton(6).Visible = True
+            analogCalButton(6).Visible = (engineData.user2TempEnable = 0)
             rtdInfoLabel(0).Visible = False
             rtdInfoLabel(1).Visible = False
             rtdInfoLabel(2).Visible = False
@@ -678,6 +678,7 @@ Public Class frmSetupUserData
             Else
                 If engineData.digitalInputType(myIndex) = DIGITAL_INPUT_TYPE_FREQUENCY Then
                     engineData.digitalInputType(myIndex) = DIGITAL_INPUT_TYPE_OFF
+                    WriteDigitalArrays()
                     HasChangedFlag = True
                 End If
             End If
