@@ -318,6 +318,7 @@ Public Class frmSpeedLimit
         ' Assigning an index outside the item list raises an exception.
         myCombo(0).SelectedIndex = engineData.slType
         myCombo(1).SelectedIndex = engineData.slArmChannel
+        invertCheckbox.Checked = (engineData.slArmInvertFlag > 0)
         myCombo(2).SelectedIndex = engineData.slChannel
         myCombo(3).SelectedIndex = engineData.slFilterType
         '
