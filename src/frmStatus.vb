@@ -386,7 +386,7 @@ Public Class frmStatus
 
                     ' The cell colour is set before the board check, and the count is written to
                     ' the same cell inside it.
-                    If engineData.coilOverCurrentCounter(ii) > 0 Then
+                    If engineData.coilOverCurrentCounter(If(daughterBoardID = DAUGHTER_BOARD_ID_IG_001 Or daughterBoardID = DAUGHTER_BOARD_ID_IG_003, ii - 2, ii)) > 0 Then
                         grid(4, jj).Style.BackColor = errorBackColor
                         grid(4, jj).Style.ForeColor = errorForeColor
                     Else
