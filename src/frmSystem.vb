@@ -60,6 +60,7 @@ Public Class frmSystem
         ' The DPI values are converted to strings with the current culture.
         addItem("dpiX              ", g.DpiX)
         addItem("dpiY              ", g.DpiY)
+        g.Dispose()
 
     End Sub
 
