@@ -213,6 +213,7 @@ Public Class frmSystemColors
         Else
             newColor = oldColor
         End If
+        color1.Dispose()
 
         ' Set the new color back in the original variable.
         If newColor <> oldColor Then
