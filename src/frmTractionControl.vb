@@ -691,7 +691,7 @@ Public Class frmTractionControl
         Next i
         For i = 0 To UBound(Me.wheelDistanceText)
             With Me.wheelDistanceText(i)
-                .myValue = 1
+                .myMinValue = 1
                 .myMaxValue = 30000
                 .myFormat = "F1"
                 .myValue = frmGlobal.ecuUnitsToDistance(frmGlobal.engineData.tcDistance(i))
@@ -1161,6 +1161,7 @@ Public Class frmTractionControl
                 e.Graphics.DrawString(caption, fontCaption, Brushes.Black, _
                               rectCaption, sf)
             End If
+            fontCaption.Dispose()
 
         End With
 
@@ -1693,6 +1694,7 @@ Public Class frmTractionControl
                     ' With only two rows, every cell already belongs to a row pass, so the column
                     ' passes are skipped.
                     If Me.selectedRowMin + 1 < Me.selectedRowMax Then
+                        updateValues()
                         For i = Me.selectedColMin To Me.selectedColMax
                             Me.SmoothCol(i, Me.selectedRowMin, Me.selectedRowMax)
                         Next i
@@ -2192,7 +2194,7 @@ Public Class frmTractionControl
             Case frmGlobal.TC_DESIRED_TYPE_ANALOG_7
                 temp = CSng(frmGlobal.VoltsToEcuUnits(frmGlobal.realTimeData.userAnalog(6).cal, 5))
             Case frmGlobal.TC_DESIRED_TYPE_ANALOG_8
-                temp = CSng(frmGlobal.VoltsToEcuUnits(frmGlobal.realTimeData.userAnalog(7).cal, 5))
+                temp = CSng(frmGlobal.VoltsToEcuUnits(frmGlobal.realTimeData.userAnalog(7).cal, 22))
             Case frmGlobal.TC_DESIRED_TYPE_DRIVEN_WHEEL
                 temp = CSng(frmGlobal.realTimeData.tcDrivenWheelSpeed(2) * 10)
             Case frmGlobal.TC_DESIRED_TYPE_NON_DRIVEN_WHEEL
