@@ -641,7 +641,7 @@ Public Class frmTriggerDiagnostics
         Next
 
         'write out info string
-        aBinaryWriter.Write(infoText)
+        aBinaryWriter.Write(If(infoText, ""))
 
         'write out delta time parameter so older versions will still work
         aBinaryWriter.Write(deltaTime)
@@ -905,6 +905,7 @@ Public Class frmTriggerDiagnostics
     'get data from peDiag file
 
     menuCapturePW.Checked = False
+    capturePulseWidth = 0
 
     okayFlag = True
     'get file name to open
@@ -1056,7 +1057,7 @@ Public Class frmTriggerDiagnostics
       directoryForCsv = System.IO.Path.GetDirectoryName(fileName)
       Using sw As New System.IO.StreamWriter(fileName)
         sw.WriteLine("Time (sec),Trigger (crank),Sync (cam)")
-        For i = 0 To UBound(graphData.yRaw, 1) - 1
+        For i = 0 To UBound(graphData.yRaw, 1)
           ' Seconds from the start of the capture: at 0.05 ms per sample, row 200 is 0.0100 s.
           ' When deltaTime is 1, the column is the row number divided by 1000.
           theTime = i * deltaTime / 1000.0!
@@ -1099,9 +1100,11 @@ Public Class frmTriggerDiagnostics
       newIndexMin = CInt(graphData.cursorAIndex + myInterval)
       newIndexMax = CInt(graphData.cursorBIndex - myInterval)
     Else
-      newIndexMin = CInt(graphData.cursorBIndex + myInterval)
-      newIndexMax = CInt(graphData.cursorAIndex - myInterval)
+      newIndexMin = CInt(graphData.cursorBIndex - myInterval)
+      newIndexMax = CInt(graphData.cursorAIndex + myInterval)
     End If
+    If newIndexMin < LBound(graphData.xData, 1) Then newIndexMin = LBound(graphData.xData, 1)
+    If newIndexMax > UBound(graphData.xData, 1) Then newIndexMax = UBound(graphData.xData, 1)
 
 
     graphData.indexMin = newIndexMin
@@ -2621,18 +2624,30 @@ Public Class frmTriggerDiagnostics
 
   Private Sub menuAutoTriggerError_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuAutoTriggerError.Click
     menuAutoTriggerError.Checked = Not menuAutoTriggerError.Checked
-    armedType = ARMED_TYPE_CRANK_ERROR
-    frmMain.Cursor = Cursors.WaitCursor
-    frmEthernet.StartDiagnostics(validRpmSampleRate, zeroRpmSampleRate, ARMED_TYPE_CRANK_ERROR, capturePulseWidth)
+    If menuAutoTriggerError.Checked = True Then
+      armedType = ARMED_TYPE_CRANK_ERROR
+      frmMain.Cursor = Cursors.WaitCursor
+      frmEthernet.StartDiagnostics(validRpmSampleRate, zeroRpmSampleRate, ARMED_TYPE_CRANK_ERROR, capturePulseWidth)
+    Else
+      armedType = ARMED_TYPE_NONE
+      frmMain.Cursor = Cursors.Default
+      frmEthernet.StopDiagnostics()
+    End If
     updateArmButton()
   End Sub
 
 
   Private Sub menuAutoTrigger_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuAutoTrigger.Click
     menuAutoTrigger.Checked = Not menuAutoTrigger.Checked
-    armedType = ARMED_TYPE_RPM
-    frmMain.Cursor = Cursors.WaitCursor
-    frmEthernet.StartDiagnostics(validRpmSampleRate, zeroRpmSampleRate, ARMED_TYPE_RPM, capturePulseWidth)
+    If menuAutoTrigger.Checked = True Then
+      armedType = ARMED_TYPE_RPM
+      frmMain.Cursor = Cursors.WaitCursor
+      frmEthernet.StartDiagnostics(validRpmSampleRate, zeroRpmSampleRate, ARMED_TYPE_RPM, capturePulseWidth)
+    Else
+      armedType = ARMED_TYPE_NONE
+      frmMain.Cursor = Cursors.Default
+      frmEthernet.StopDiagnostics()
+    End If
     updateArmButton()
   End Sub
 
