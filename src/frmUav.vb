@@ -346,7 +346,7 @@ Public Class frmUav
             tempCombo(TEMP_COMBO_EXHAUST_2).SelectedIndex = 0
         End If
 
-        If frmGlobal.engineData.uavFuelResetPort < UBound(frmGlobal.uavFuelResetArray) Then
+        If frmGlobal.engineData.uavFuelResetPort <= UBound(frmGlobal.uavFuelResetArray) Then
             fuelCombo.SelectedIndex = frmGlobal.engineData.uavFuelResetPort
         Else
             fuelCombo.SelectedIndex = 0
