@@ -82,7 +82,12 @@ Public Class frmUser
         ' the type choice is hidden.
         If ignitionOnlyFlag = True Then
             Me.Text = "U" & (myIndex + 1) & " - Modify Ignition"
-            engineData.user(myIndex).type = USER_TYPE_MODIFY_IGNITION
+            If engineData.user(myIndex).type <> USER_TYPE_MODIFY_IGNITION Then
+                engineData.user(myIndex).type = USER_TYPE_MODIFY_IGNITION
+                Call setupTypeDefaults()
+                Call setupEnables()
+                WriteUserArrays(myIndex)
+            End If
             typeCombo.Visible = False
         Else
             Me.Text = "U" & (myIndex + 1) & " - Modify Fuel/Ignition"
