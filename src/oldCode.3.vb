@@ -56,10 +56,12 @@ Partial Module oldCode
                 temp8 = bReader.ReadByte()
             Next
             counter = bReader.ReadByte()                                                                    'first byte after trash bytes is
-            ' A wrong signature only shows a box. Reading carries on, and the return value is not
-            ' changed by this check.
+            ' A wrong signature shows a box and stops reading before any table is touched, and the
+            ' function returns False.
             If counter <> 170 Then                                                                          'the first signature. 170 or 0xAA
                 MsgBox("File Error")
+                ReadData_V_2 = False
+                Exit Function
             End If
             If index = 0 Or index = 1 Then
                 ' Reads row by row over rpm, then across load. Swapping the loop order would
