@@ -916,11 +916,9 @@ Partial Module oldCode
                 frmGlobal.engineData.uavFuelCorrectionMaxFactor = bReader.ReadUInt16
 
                 xChecksum = bReader.ReadByte 'was uavFuelBottomStartupCorFac
-                ' ReadInt16 is stored into a Byte. A value outside 0 to 255 raises an
-                ' OverflowException (unless integer overflow checks are turned off), and the whole
-                ' load then fails through the Catch.
-                xChecksum = bReader.ReadInt16 'was uavFuelBottomStartup stuff
-                xChecksum = bReader.ReadInt16 'unknown
+                ' Two Int16 values are read into a Short and dropped.
+                digitalValue = bReader.ReadInt16 'was uavFuelBottomStartup stuff
+                digitalValue = bReader.ReadInt16 'unknown
 
                 'read off the last empty points
                 For i As Integer = 0 To 241
