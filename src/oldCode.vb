@@ -170,9 +170,9 @@ Partial Module oldCode
                 enable = bReader.ReadByte  ' skip byte
                 engineData.tpsSensorMaxVolts = bReader.ReadUInt16
                 engineData.tpsSensorMinVolts = bReader.ReadUInt16
-                ' With VB's default integer overflow checking, a stored value above 32767 makes
-                ' this conversion throw, and the load ends in the Catch below.
-                engineData.triggerReferenceAngle = CType(bReader.ReadUInt16, Short)
+                ' The field is unsigned, so the stored value is read unsigned, as the other readers
+                ' do; a negative angle (stored above 32767) loads as stored.
+                engineData.triggerReferenceAngle = bReader.ReadUInt16
                 engineData.minOpenTime = bReader.ReadUInt16
                 engineData.peakCurrent = bReader.ReadUInt16
                 engineData.holdCurrent = bReader.ReadUInt16
@@ -264,9 +264,8 @@ Partial Module oldCode
 
                 For i = 0 To 8
 
-                    ' With overflow checking on, a negative stored value makes this conversion
-                    ' throw.
-                    u = CType(bReader.ReadInt16, UInt16)
+                    ' The signed value is read as stored and discarded.
+                    test = bReader.ReadInt16
 
                 Next i
 
