@@ -106,4 +106,47 @@ Public Class CsvAndPasswordTests
                          End Try
                      End Sub)
     End Sub
+
+    ''' <summary>Reads a log through the tracer's "Read lambda/AFR" button on a TPS load, with every
+    ''' row at an rpm and load between breakpoints 2 and 3, and gives the mean lambda of that cell.
+    ''' row(rpm, tps) makes one log row.</summary>
+    Private Shared Function MeanLambdaFromLog(header As String, rows As Func(Of String, String, String())) As Single
+        Dim mean As Single
+        MainForm()
+        UiThread.Run(Sub()
+                         Dim rpm = ((CInt(arrayData.rpmArray(2)) + arrayData.rpmArray(3)) \ 2).ToString()
+                         Dim tps = ((CInt(arrayData.loadArray(2)) + arrayData.loadArray(3)) / 20).ToString()
+                         Dim file = Path.Combine(Path.GetTempPath(), "log-" & Guid.NewGuid().ToString("N") & ".csv")
+                         IO.File.WriteAllText(file, header & vbCrLf & String.Join(vbCrLf, rows(rpm, tps)) & vbCrLf)
+                         Dim loadType = frmGlobal.engineData.loadType
+                         Dim row = UBound(arrayData.loadArray) - 2
+                         frmGlobal.engineData.loadType = frmGlobal.LOAD_TYPE_TPS
+                         frmGlobal.lambdaArray(2, row) = 0
+                         Dim tracer = Global.quateTra.My.MyProject.Forms.frmMain.frmFuelGrid.myFrmTracer
+                         Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                         Dim read = GetType(frmGradient).GetField("readFileButton", flags).GetValue(tracer)
+                         AnswerFileDialog(file)
+                         GetType(Button).GetMethod("OnClick", flags).Invoke(read, {EventArgs.Empty})
+                         frmGlobal.engineData.loadType = loadType
+                         IO.File.Delete(file)
+                         mean = frmGlobal.lambdaArray(2, row)
+                     End Sub)
+        Return mean
+    End Function
+
+    <Fact>
+    Public Sub LogRowWithOtherFieldCountIsSkippedAndTheRowsAfterItAreKept()
+        Dim mean = MeanLambdaFromLog("Time (sec),RPM,TPS (%),Measured Lambda #1,Target Lambda,Lambda/AFR STF #1 (%),",
+                                     Function(rpm, tps) {"0.1," & rpm & "," & tps & ",0.9,1.0,100,",
+                                                         "0.2," & rpm & "," & tps & ",",
+                                                         "0.3," & rpm & "," & tps & ",1.1,1.0,100,"})
+        Assert.Equal(1.0F, mean, 3)
+    End Sub
+
+    <Fact>
+    Public Sub LogWithRpmInTheFirstColumnIsRead()
+        Dim mean = MeanLambdaFromLog("RPM,TPS (%),Measured Lambda #1,Target Lambda,Lambda/AFR STF #1 (%),",
+                                     Function(rpm, tps) {rpm & "," & tps & ",0.9,1.0,100,"})
+        Assert.Equal(0.9F, mean, 3)
+    End Sub
 End Class
