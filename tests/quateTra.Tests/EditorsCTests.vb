@@ -107,4 +107,24 @@ Public Class EditorsCTests
             EcuStandIn.Disconnect()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ItemPickedFromTheListAfterAWheelTurnAtTheFirstItemIsKept()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim oldType = frmGlobal.engineData.digitalInputType(2)
+                         f.MenuDigitalInputs.PerformClick()
+                         Dim combo = Find(Of MyComboBox)(Forms.frmDigitalInput, 2)
+                         combo.SelectedIndex = 0
+                         Dim onCombo = Function(name As String) GetType(ComboBox).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                         onCombo("OnMouseWheel").Invoke(combo, {New MouseEventArgs(MouseButtons.None, 0, 5, 5, 120)})
+                         onCombo("OnDropDown").Invoke(combo, {EventArgs.Empty})
+                         combo.SelectedIndex = frmGlobal.DIGITAL_INPUT_TYPE_FIXED_ADVANCE
+                         onCombo("OnDropDownClosed").Invoke(combo, {EventArgs.Empty})
+                         Assert.Equal(frmGlobal.DIGITAL_INPUT_TYPE_FIXED_ADVANCE, combo.SelectedIndex)
+                         Assert.Equal(frmGlobal.DIGITAL_INPUT_TYPE_FIXED_ADVANCE, CInt(frmGlobal.engineData.digitalInputType(2)))
+                         frmGlobal.engineData.digitalInputType(2) = oldType
+                         Forms.frmDigitalInput.UpdateForm()
+                     End Sub)
+    End Sub
 End Class
