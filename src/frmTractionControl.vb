@@ -2281,7 +2281,7 @@ Public Class frmTractionControl
             Try
                 mySingle = CSng(Me.xGrid.Item(0, e.RowIndex).Value)
             Catch
-                mySingle = frmGlobal.engineData.tcDesiredArray.xArray(e.RowIndex)
+                mySingle = CSng(decodeEcuData(frmGlobal.engineData.tcDesiredArray.xArray(e.RowIndex), frmGlobal.engineData.tcDesiredArray.xType))
             End Try
 
             For i = Me.selectedRowMin To Me.selectedRowMax
@@ -2326,7 +2326,7 @@ Public Class frmTractionControl
             Try
                 mySingle = CSng(Me.yGrid.Item(e.ColumnIndex, 0).Value)
             Catch
-                mySingle = frmGlobal.engineData.tcDesiredArray.yArray(e.ColumnIndex)
+                mySingle = CSng(decodeEcuData(frmGlobal.engineData.tcDesiredArray.yArray(e.ColumnIndex), frmGlobal.engineData.tcDesiredArray.yType))
             End Try
 
             For i = Me.selectedColMin To Me.selectedColMax
