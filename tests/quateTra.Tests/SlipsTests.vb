@@ -175,4 +175,79 @@ Public Class SlipsTests
                      End Sub)
         Directory.Delete(folder, True)
     End Sub
+
+    <Fact>
+    Public Sub CompensationTemperatureTextThatIsNoNumberKeepsItsBreakpoint()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim sensor = engineData.airTempSensorType, enable = engineData.fuelCompAirEnable
+                         Dim saved = CType(engineData.comp(0).tempArray.Clone(), Short())
+                         ' Table on, so that its grids take edits.
+                         engineData.airTempSensorType = 1
+                         engineData.fuelCompAirEnable = 1
+                         f.OpenCompA(0)
+                         Dim temps = AllIn(f.frmCompArray(0)).OfType(Of MyOtherDataGridView)().First(Function(g) g.RowCount = 1 AndAlso g.ColumnCount = saved.Length)
+                         Dim last = saved.Length - 1
+                         temps.Focus()
+                         temps.CurrentCell = temps(last, 0)
+                         Assert.True(temps.BeginEdit(True))
+                         temps.EditingControl.Text = "x"
+                         temps.EndEdit()
+                         Dim kept = engineData.comp(0).tempArray(last)
+                         engineData.comp(0).tempArray = saved
+                         engineData.airTempSensorType = sensor
+                         engineData.fuelCompAirEnable = enable
+                         f.frmCompArray(0).Visible = False
+                         Assert.Equal(saved(last), kept)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PwmDeadBandOnAnalog8KeepsVoltsAboveFive()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim output = engineData.digitalOutputType(0)
+                         Dim flag = engineData.pwm(0).closedLoopFlag, type = engineData.pwm(0).closedLoopType, band = engineData.pwm(0).deadBand
+                         engineData.digitalOutputType(0) = CByte(DIGITAL_OUTPUT_TYPE_TABLE_PWM)
+                         engineData.pwm(0).closedLoopFlag = 1
+                         engineData.pwm(0).closedLoopType = CByte(PWM_CLOSED_LOOP_TYPE_ANALOG_8)
+                         f.OpenPwm(0)
+                         Dim box = AllIn(f.frmPwmArray(0)).OfType(Of MyTextBox)().First(Function(b) TypeOf b.Tag Is Integer AndAlso CInt(b.Tag) = 5 AndAlso b.Parent.Controls.OfType(Of ComboBox)().Any())
+                         LeaveBox(box, "12")
+                         Dim stored = engineData.pwm(0).deadBand
+                         engineData.pwm(0).deadBand = band
+                         engineData.pwm(0).closedLoopType = type
+                         engineData.pwm(0).closedLoopFlag = flag
+                         engineData.digitalOutputType(0) = output
+                         f.frmPwmArray(0).Visible = False
+                         ' Millivolts, as EcuUnitsToVolts reads them back.
+                         Assert.Equal(12000S, stored)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LaunchControlTextThatIsNoNumberLeavesTheSelectedCells()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim saved = CType(engineData.lcRevLimitRpmArray.Clone(), Short())
+                         engineData.lcRevLimitRpmArray(2) = 5000
+                         engineData.lcRevLimitRpmArray(3) = 6000
+                         Dim shown = f.menuLaunchControl.Visible
+                         f.menuLaunchControl.Visible = True
+                         f.menuLaunchControl.PerformClick()
+                         f.menuLaunchControl.Visible = shown
+                         ' Grid 0 is the rev limit table.
+                         Dim grid = AllIn(Forms.frmLaunchControl).OfType(Of simpleGrid)().First(Function(g) g.Tag IsNot Nothing AndAlso CInt(g.Tag) = 0)
+                         grid.Focus()
+                         grid.CurrentCell = grid(2, 0)
+                         grid(3, 0).Selected = True
+                         Assert.True(grid.BeginEdit(True))
+                         grid.EditingControl.Text = "x"
+                         grid.EndEdit()
+                         Dim kept = engineData.lcRevLimitRpmArray(3)
+                         engineData.lcRevLimitRpmArray = saved
+                         Forms.frmLaunchControl.Close()
+                         Assert.Equal(6000S, kept)
+                     End Sub)
+    End Sub
 End Class
