@@ -29,10 +29,9 @@ Partial Public Class Ecu
     Private Shared ReadOnly Slots As New Dictionary(Of String, Integer) From {{"3E", 8}, {"3F", 6}, {"40", 8}}
 
     ' Where each write lands: "write-command W-start block R-start length". Length 0 copies as much
-    ' as fits. Block "xx.*" takes its slot from W[6]. Idle ('#') and launch ('Y') land field by
-    ' field where ReadIdle and ReadlaunchControl read them, which is not always one byte before
-    ' where WriteIdle and WriteLaunchControl put them: the disable and adaptive fields, the anti-lag
-    ' temperature type and limit (the idle target positions are not read back). The settings
+    ' as fits. Block "xx.*" takes its slot from W[6]. Idle ('#') lands field by field where
+    ' ReadIdle reads it, which is not always one byte before where WriteIdle puts it: the disable
+    ' and adaptive fields (the idle target positions are not read back). The settings
     ' writes (0x1E and the others that fill blocks 0x08/0x09) are split field by field into the
     ' positions ReadOther and ReadOtherTwo read them from; a few 0x1E fields also land in the blocks
     ' that read them later in GetEcuData (comp enables, starting, accel, basic-mode password,
@@ -40,7 +39,7 @@ Partial Public Class Ecu
     Private Shared ReadOnly MapText As String() = {
         "23 6 44 5 130", "23 144 44 143 32", "23 176 44 135 7", "23 183 44 175 2", "23 186 44 177 9",
         "56 6 45 5 0", "57 6 47 5 0", "58 6 48 5 0",
-        "59 6 49 5 99", "59 105 49 106 1", "59 106 49 104 2", "59 108 49 107 0", "5A 6 4A 5 0",
+        "59 6 49 5 0", "5A 6 4A 5 0",
         "5C 6 4D 5 0", "5D 6 4E 5 0", "83 6 82 5 0", "27 6 3C 5 0", "28 6 3D 5 16", "26 6 13 6 0",
         "54 6 41 4 0", "29 7 3E.* 4 0", "2B 7 3F.* 4 0", "51 7 40.* 4 0",
         "1E 6 08 5 17", "1E 23 08 42 1", "1E 23 3F.4 4 1", "1E 24 08 41 1", "1E 25 09 656 1",
