@@ -70,7 +70,11 @@ Partial Module oldCode
             Next
 
             xChecksum = bReader.ReadByte
-            If xChecksum <> &HAA Then MsgBox("File Error")
+            ' A wrong marker stops reading before any table is touched, and the load fails.
+            If xChecksum <> &HAA Then
+                MsgBox("File Error")
+                Return False
+            End If
             'end of pelrilin file name
 
             'data is always stored 1 point past max value
