@@ -70,11 +70,13 @@ Partial Module oldCode
                 data = bReader.ReadByte
             Next J
 
-            ' A wrong section marker shows a message, but reading goes on and the return value is
-            ' unchanged.
+            ' A wrong section marker shows a message and stops reading before any table is
+            ' touched, and the function returns False.
             data = bReader.ReadByte
             If (data <> 170) Then
                 MsgBox("File Error")
+                ReadData_V_3 = False
+                Exit Function
             End If
 
             If (index = 0) Or (index = 1) Then
