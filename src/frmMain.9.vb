@@ -92,10 +92,12 @@ Partial Public Class frmMain
 
             'Just to be sure look for the valid first table data
             bTemp = bReader.ReadByte()
-            ' Byte 170 is expected just before the first table. A mismatch shows a message, but
-            ' reading continues and the result is not changed by it.
+            ' Byte 170 is expected just before the first table. A mismatch shows a message and
+            ' stops reading before any table is touched, and the result is False.
             If bTemp <> 170 Then
                 MsgBox("File Error")
+                ReadData_V_5 = False
+                Exit Function
             End If
 
             'read each table 
