@@ -246,4 +246,19 @@ Public Class EcuTests
                          Assert.Equal(0, frmGlobal.realTimeData.rpm.cal)
                      End Sub)
     End Sub
+
+    <Fact>
+    Public Sub AntiLagTemperatureTypeAndLimitReadBackAsWritten()
+        Online()
+        UiThread.Run(Sub()
+                         frmGlobal.engineData.alTempType = 2
+                         frmGlobal.engineData.alTempLimit = 900
+                         frmGlobal.engineData.alRevLimitRpm = 4500
+                         Assert.True(frmEthernet.WriteLaunchControl())
+                     End Sub)
+        Online()
+        Assert.Equal(CByte(2), frmGlobal.engineData.alTempType)
+        Assert.Equal(900S, frmGlobal.engineData.alTempLimit)
+        Assert.Equal(4500S, frmGlobal.engineData.alRevLimitRpm)
+    End Sub
 End Class
