@@ -128,4 +128,35 @@ Public Class JoinsTests
                          f.frmUserArray(3).Visible = False
                      End Sub)
     End Sub
+
+    <Fact>
+    Public Sub SavedWithSecondaryTablesInUseOpensWithItsSettings()
+        Dim f = Loaded()
+        UiThread.Run(Sub()
+                         Dim fuel = arrayData.fuel.raw(3, 4)
+                         Dim primary = arrayData.fuelSwapped(3, 4)
+                         ' In use, the secondary set is edited and the primary set waits in the swapped arrays.
+                         arrayData.fuelSwapped(3, 4) = 55
+                         engineData.oilInjectionPulseWidth = 321
+                         engineData.lambda2UpperBounds = engineData.lambda1UpperBounds + 1
+                         ' Saved while in use; opening is refused then, so it opens after the change back.
+                         Dim file = Path.Combine(Path.GetTempPath(), "joins-" & Guid.NewGuid().ToString("N") & ".ped")
+                         UiThread.Answer = "OK"
+                         usingSecondaryTablesFlag = True
+                         Try
+                             ClickWithFile(f.SaveToolStripMenuItem, file)
+                         Finally
+                             usingSecondaryTablesFlag = False
+                         End Try
+                         setTables(0)
+                         ClickWithFile(f.OpenToolStripMenuItem, file)
+                         UiThread.Answer = "No"
+                         IO.File.Delete(file)
+                         Assert.Equal(55, arrayData.fuel.raw(3, 4))
+                         Assert.Equal(321, engineData.oilInjectionPulseWidth)
+                         Assert.Equal(engineData.lambda1UpperBounds + 1, engineData.lambda2UpperBounds)
+                         arrayData.fuel.raw(3, 4) = fuel
+                         arrayData.fuelSwapped(3, 4) = primary
+                     End Sub)
+    End Sub
 End Class
