@@ -307,7 +307,10 @@ Public Class frmLambdaArray
                 success = frmEthernet.ResetLambdaCorrectionArray(selectedRowMin, selectedRowMax, selectedColMin, selectedColMax)
                 If success Then
                     success = frmEthernet.ReadAfrCorrectionArray
-                    If success Then LoadData()
+                    If success Then
+                        LoadData()
+                        updateCursor(True)
+                    End If
                 End If
             End If
         Else
