@@ -36,8 +36,8 @@ Partial Public Class frmMain
 
         ' VB mixes Boolean and integer here: a True operand becomes -1 (all bits set), so bit &H4
         ' survives the And only while superUserFlag is False. A super user never gets this box.
-        ' Unlike the F-Ram test, this one does not require ecuOnline.
-        If (((realTimeData.systemStatus2 And &H4) And (superUserFlag = False)) <> 0) Then
+        ' Like the F-Ram test, this one is gated on ecuOnline, so the box does not repeat.
+        If (((realTimeData.systemStatus2 And &H4) And (superUserFlag = False)) <> 0) And ecuOnline Then
             myMsgBox("Hardware Failure: Firmware", myMsgBoxType.Critical)
             ecuOnline = False
         End If
