@@ -256,7 +256,7 @@ Partial Public Class frmPwm
             Case PWM_TYPE_ANALOG_7
                 Return VoltsToEcuUnits(realTimeData.userAnalog(6).cal, 5.0!)
             Case PWM_TYPE_ANALOG_8
-                Return VoltsToEcuUnits(realTimeData.userAnalog(7).cal, 5.0!)
+                Return VoltsToEcuUnits(realTimeData.userAnalog(7).cal, 22.0!)
             Case PWM_TYPE_USER_1_TEMP
                 Return TemperatureToEcuUnits(realTimeData.user1Temp.cal)
             Case PWM_TYPE_USER_2_TEMP
