@@ -406,9 +406,9 @@ Partial Public Class frmSetup
         If setupFlag = False Then
             If engineData.syncSensorType <> SyncSensorCombo.SelectedIndex Then
                 engineData.syncSensorType = SyncSensorCombo.SelectedIndex
-                ' Sensor type 0 hides the sync pulse and sync tooth controls. Their stored values
-                ' are left as they are and are still sent in the setup block.
-                If engineData.syncSensorType = 0 Then
+                ' Sensor types 0 and 3 hide the sync pulse and sync tooth controls. Their stored
+                ' values are left as they are and are still sent in the setup block.
+                If engineData.syncSensorType = 0 Or engineData.syncSensorType = 3 Then
                     SyncPulseCombo.Visible = False
                     syncToothText.Visible = False
                     syncToothLabel.Visible = False
