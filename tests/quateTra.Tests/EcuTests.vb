@@ -261,4 +261,72 @@ Public Class EcuTests
         Assert.Equal(900S, frmGlobal.engineData.alTempLimit)
         Assert.Equal(4500S, frmGlobal.engineData.alRevLimitRpm)
     End Sub
+
+    ''' <summary>Opens the data logger, picks RPM, TPS and MAP and logs for a moment, as
+    ''' DataLoggerDownloadWritesACsv does.</summary>
+    Private Shared Sub LogAMoment(f As frmMain)
+        f.menuDataAcq.PerformClick()
+        UiThread.Pump(700)
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               Dim d = Application.OpenForms.OfType(Of frmDataAcquisitionChannel)().FirstOrDefault(Function(x) x.Visible)
+                               If d Is Nothing Then Return
+                               t.Dispose()
+                               For i = 0 To d.channelList.Items.Count - 1
+                                   d.channelList.SetItemChecked(i, i = 0 OrElse i = 4 OrElse i = 6)
+                               Next
+                               d.doneButton.PerformClick()
+                           End Sub
+        t.Start()
+        Forms.frmDataAcquisition.ChannelButton.PerformClick()
+        UiThread.Pump(300)
+        Forms.frmDataAcquisition.StartButton.PerformClick()
+        UiThread.Pump(1500)
+        Forms.frmDataAcquisition.StartButton.PerformClick()
+        UiThread.Pump(1200)
+    End Sub
+
+    <Fact>
+    Public Sub DataLoggerDownloadTakesAnUpperCaseExtension()
+        Dim f = MainForm()
+        Online()
+        Dim csv = Path.Combine(Path.GetTempPath(), "ecutests-" & Guid.NewGuid().ToString("N"))
+        UiThread.Run(Sub()
+                         LogAMoment(f)
+                         UiThread.Messages.Clear()
+                         AnswerFileDialog(csv & ".CSV")
+                         AllIn(Forms.frmDataAcquisition).OfType(Of Button)().First(Function(b) b.Text = "Get File").PerformClick()
+                         Assert.True(Shown("File Transfer Success!"))
+                     End Sub)
+        Dim lines = File.ReadAllLines(csv & "_001.csv")
+        File.Delete(csv & "_001.csv")
+        Assert.StartsWith("Time (sec),RPM,TPS (%),MAP", lines(0))
+    End Sub
+
+    <Fact>
+    Public Sub DataLoggerDownloadEndsWhenTheLoggerWritesPageZero()
+        Dim f = MainForm()
+        Online()
+        Dim csv = Path.Combine(Path.GetTempPath(), "ecutests-" & Guid.NewGuid().ToString("N"))
+        UiThread.Run(Sub()
+                         LogAMoment(f)
+                         UiThread.Messages.Clear()
+                         ' The logger has wrapped round and writes page 0 again, as the live data tells.
+                         frmGlobal.realTimeData.dataAcqWrapFlag = 1
+                         frmGlobal.realTimeData.dataAcqPage = 0
+                         ' A download that does not end within 20 s is cancelled as a user would.
+                         Dim t As New Timer With {.Interval = 20000}
+                         AddHandler t.Tick, Sub()
+                                                t.Dispose()
+                                                AllIn(Forms.frmDataAcquisition).OfType(Of Button)().First(Function(b) b.Text.StartsWith("Cancel File")).PerformClick()
+                                            End Sub
+                         t.Start()
+                         AnswerFileDialog(csv & ".csv")
+                         AllIn(Forms.frmDataAcquisition).OfType(Of Button)().First(Function(b) b.Text = "Get File").PerformClick()
+                         t.Dispose()
+                         Assert.False(Shown("Canceled"))
+                         Assert.True(Shown("File Transfer Success!"))
+                     End Sub)
+        File.Delete(csv & "_001.csv")
+    End Sub
 End Class
