@@ -2246,7 +2246,7 @@ Public Class frmTriggerDiagnostics
       graphData.yMax(j) = graphData.yRaw(graphData.indexMin + graphData.indexOffset, j)
       graphData.yMin(j) = graphData.yMax(j)
 
-      For i = graphData.indexMin + graphData.indexOffset To graphData.indexMax + graphData.indexOffset - 1
+      For i = graphData.indexMin + graphData.indexOffset To graphData.indexMax + graphData.indexOffset
         If graphData.yRaw(i, j) > graphData.yMax(j) Then
           graphData.yMax(j) = graphData.yRaw(i, j)
         End If
