@@ -184,16 +184,16 @@ Public Class frmInputDiagnostics
         ' highlighted.
         grid.ClearSelection()
 
-        Dim calbigits As String
+        Dim tempUnitSuffix As String
         Dim temp As Single
 
         'set temp unit based on system temp type
         If engineData.systemTempType = 0 Then
             ' A systemTempType of 0 means Fahrenheit and any other value means Celsius. The suffix
             ' is shared by every temperature cell below.
-            calbigits = " (" & myDegChar & "F)"
+            tempUnitSuffix = " (" & myDegChar & "F)"
         Else
-            calbigits = " (" & myDegChar & "C)"
+            tempUnitSuffix = " (" & myDegChar & "C)"
         End If
 
         ' tps positions
@@ -235,7 +235,7 @@ Public Class frmInputDiagnostics
         If engineData.airTempSensorType > 0 Then
             grid.Item(1, 3).Value = CStr(realTimeData.air.raw.ToString("F0"))
             grid.Item(2, 3).Value = BitsToVolts(CUShort(realTimeData.air.raw)).ToString("F2") + " (V)"
-            grid.Item(3, 3).Value = CStr(realTimeData.air.cal.ToString("F0") + calbigits)
+            grid.Item(3, 3).Value = CStr(realTimeData.air.cal.ToString("F0") + tempUnitSuffix)
         Else
             grid.Item(1, 3).Value = ""
             grid.Item(2, 3).Value = ""
@@ -247,7 +247,7 @@ Public Class frmInputDiagnostics
         If engineData.waterTempSensorType > 0 Then
             grid.Item(1, 4).Value = CStr(realTimeData.water.raw.ToString("F0"))
             grid.Item(2, 4).Value = BitsToVolts(CUShort(realTimeData.water.raw)).ToString("F2") + " (V)"
-            grid.Item(3, 4).Value = CStr(realTimeData.water.cal.ToString("F0") + calbigits)
+            grid.Item(3, 4).Value = CStr(realTimeData.water.cal.ToString("F0") + tempUnitSuffix)
         Else
             grid.Item(1, 4).Value = ""
             grid.Item(2, 4).Value = ""
@@ -293,7 +293,7 @@ Public Class frmInputDiagnostics
         ' When enabled, the calibrated cell of Analog Input #5 shows the user temperature instead
         ' of its scaled value.
         If engineData.user1TempEnable > 0 Then
-            grid.Item(3, 9).Value = CStr(realTimeData.user1Temp.cal.ToString("F0") + calbigits)
+            grid.Item(3, 9).Value = CStr(realTimeData.user1Temp.cal.ToString("F0") + tempUnitSuffix)
         Else
             grid.Item(3, 9).Value = CStr(realTimeData.userAnalog(4).userValue.ToString("F2"))
         End If
@@ -312,7 +312,7 @@ Public Class frmInputDiagnostics
         grid.Item(2, 11).Value = CStr(realTimeData.userAnalog(6).cal.ToString("F2") + " (V)")
         ' Analog Input #7 switches to the second user temperature in the same way.
         If engineData.user2TempEnable > 0 Then
-            grid.Item(3, 11).Value = CStr(realTimeData.user2Temp.cal.ToString("F0") + calbigits)
+            grid.Item(3, 11).Value = CStr(realTimeData.user2Temp.cal.ToString("F0") + tempUnitSuffix)
         Else
             grid.Item(3, 11).Value = CStr(realTimeData.userAnalog(6).userValue.ToString("F2"))
         End If

@@ -455,7 +455,7 @@ Partial Public Class frmMain
 
 
     Private Sub menuCopyToClipboard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuCopyToClipboard.Click
-        Dim Areag As Graphics
+        Dim areaGraphics As Graphics
         Dim Area As Rectangle
 
         ' Pending window messages are processed first, so the menu that was just clicked has been
@@ -469,8 +469,8 @@ Partial Public Class frmMain
         ' the client area.
         bmpScreen = New System.Drawing.Bitmap(Area.Width, Area.Height, Imaging.PixelFormat.Format32bppArgb)
 
-        Areag = Graphics.FromImage(bmpScreen)
-        Areag.CopyFromScreen(Area.Top, Area.Left, 0, 0, Area.Size, CopyPixelOperation.SourceCopy)
+        areaGraphics = Graphics.FromImage(bmpScreen)
+        areaGraphics.CopyFromScreen(Area.Top, Area.Left, 0, 0, Area.Size, CopyPixelOperation.SourceCopy)
 
         My.Computer.Clipboard.SetImage(bmpScreen)
         myMsgBox("Display copied to the clipboard.", myMsgBoxType.Ok)

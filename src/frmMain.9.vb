@@ -24,7 +24,7 @@ Partial Public Class frmMain
         Dim bTemp As Byte
         Dim bTemp1 As Byte
         Dim optionEnable As Boolean
-        Dim growlMsg As String
+        Dim errorMessage As String
         Dim sTemp As UShort
         Dim sTempS As Short
         Dim msg As myMsgBoxAnswer
@@ -1277,10 +1277,10 @@ Partial Public Class frmMain
 
         Catch
 
-            growlMsg = "An error has occured while reading your file." & vbCrLf & _
+            errorMessage = "An error has occured while reading your file." & vbCrLf & _
                         "Please resave the file and try to load it again."
 
-            myMsgBox(growlMsg, myMsgBoxType.Critical)
+            myMsgBox(errorMessage, myMsgBoxType.Critical)
             ReadData_V_5 = False
         End Try
 

@@ -1136,18 +1136,18 @@ Public Class frmTractionControl
     ''' Draws each tab caption centred, in bold for the selected tab.
     ''' </summary>
     Private Sub tcTab_DrawItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles tcTab.DrawItem
-        Dim balkon As TabControl
+        Dim tabs As TabControl
         Dim rectCaption As System.Drawing.Rectangle
         Dim fontCaption As System.Drawing.Font
 
         Dim sf As System.Drawing.StringFormat = New System.Drawing.StringFormat
 
-        balkon = CType(sender, TabControl)
+        tabs = CType(sender, TabControl)
 
         sf.Alignment = StringAlignment.Center
         sf.LineAlignment = StringAlignment.Center
 
-        With balkon
+        With tabs
             Dim caption As String = CStr(.TabPages(e.Index).Text)
             rectCaption = New Rectangle(e.Bounds.Left, e.Bounds.Top, _
                                         e.Bounds.Width, e.Bounds.Height)
