@@ -12,7 +12,6 @@ Partial Module frmEthernet
     Private Sub calPwmCtrlData()
         Dim index As Integer
         Dim scalar As Single
-        Dim dspf As Byte
         Dim closedLoopType As Byte
         Dim analogIndex As Integer
 
@@ -48,8 +47,7 @@ Partial Module frmEthernet
 
             ' Unit conversion runs only after scaling, because the offsets below apply to scaled
             ' values, not raw counts.
-            dspf = engineData.pwm(index).closedLoopType
-            Select Case dspf
+            Select Case closedLoopType
                 Case PWM_CLOSED_LOOP_TYPE_AIR, PWM_CLOSED_LOOP_TYPE_WATER
                     If engineData.systemTempType = 1 Then
                         realTimeData.pwmCtrlDesired(index) = (realTimeData.pwmCtrlDesired(index) - 32.2) * 5 / 9

@@ -16,7 +16,7 @@ Partial Module frmGlobal
         Dim y() As Byte
         Dim k As Integer
         Dim m As Integer
-        Dim zzz, zCount As Integer
+        Dim zCount As Integer
         Dim rowCount1 As Integer
         Dim colCount1 As Integer
 
@@ -181,11 +181,6 @@ Partial Module frmGlobal
 
             i = i - 6
             For r = 0 To arrayData.rpmPoints
-                If r = 0 Then
-                    zzz = c
-                Else
-                    zzz = zzz + 1
-                End If
                 arrayData.fuel.raw(r, c) = CUShort(i)
                 arrayData.fuelSwapped(r, c) = CUShort(i)
 
