@@ -12,7 +12,7 @@ Partial Module frmGlobal
     ''' a TypeInitializationException and no member of frmGlobal can be used for the rest of the
     ''' run. versionString must stay above CFG_FILE_NAME, which reads it while initializing.
     ''' </summary>
-    Public versionString As String = CStr(4) & "." & frmEthernet.padZeros(0, 2) & "." & frmEthernet.padZeros(13, 2)
+    Public versionString As String = CStr(versionMajor) & "." & frmEthernet.padZeros(versionMinor, 2) & "." & frmEthernet.padZeros(versionBuild, 2)
     ''' <summary>
     ''' The version is part of the file name, so changing any of the three version parts makes the
     ''' program look for a different configuration file. Settings saved under the old name are not
@@ -1517,15 +1517,15 @@ Partial Module frmGlobal
     ' trigger wheel configuration
     ' trigger wheel sharing of code
     ' EM3 code is used on EmTwo that is a good thing
-    Public frm3DFuelPlot As New frm3dPlot(1)
+    Public frm3DFuelPlot As New frm3dPlot(ecmFuel)
     ''' <summary>
     ''' Each plot window is built once, while the module initializes, and is shared by every caller.
     ''' A window shown with Show and then closed with Close is disposed and cannot be shown again.
     ''' </summary>
-    Public frm3DIgnitionPlot As New frm3dPlot(2)
-    Public frm3DLambdaDesired As New frm3dPlot(3)
-    Public frm3DLambdaCorrection As New frm3dPlot(4)
-    Public frm3dGraph As New frm3dPlot(5)
+    Public frm3DIgnitionPlot As New frm3dPlot(ecmIgnition)
+    Public frm3DLambdaDesired As New frm3dPlot(ecmLambdaDesired)
+    Public frm3DLambdaCorrection As New frm3dPlot(ecmLambdaCorrection)
+    Public frm3dGraph As New frm3dPlot(compOrPwm)
 
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
     ' trigger wheel work is being done
