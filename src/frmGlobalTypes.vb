@@ -973,7 +973,7 @@ Partial Module frmGlobal
     Public Const OIL_INJECT_WINDOW As Integer = 88
     Public Const TABLE_0B As Integer = 30
 
-    ' frm3dPlot data types, as frmGlobal.2.vb creates the plots (New frm3dPlot(1..5))
+    ' frm3dPlot data types, as frmGlobal.Fields.vb creates the plots
     Public Const ecmFuel As Integer = 1
     Public Const ecmIgnition As Integer = 2
     Public Const ecmLambdaDesired As Integer = 3
@@ -1091,7 +1091,7 @@ Public Enum myMsgBoxAnswer
     No = MsgBoxResult.No
 End Enum
 
-' Byte codes that the version 4 tuning file reader (oldCode.4.vb) casts its fields to.
+' Byte codes that the version 3 tuning file reader (oldCode.ReadDataV3.vb) casts its fields to.
 Public Enum flagType As Byte
     disabled = 0
     enabled = 1

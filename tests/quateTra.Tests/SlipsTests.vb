@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 16: undo after paste, table markers, the transport-delay grid, copying the secondary target
+''' Undo after paste, table markers, the transport-delay grid, copying the secondary target
 ''' lambda table, the coolant calibration and the display layout folder, each through its window.
 ''' </summary>
 Public Class SlipsTests
