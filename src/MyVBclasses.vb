@@ -163,7 +163,7 @@ Public Class MyDataGridView
         MyBase.OnRowHeaderMouseClick(e)
     End Sub
     Protected Overrides Sub OnCellMouseDown(ByVal e As DataGridViewCellMouseEventArgs)
-        If Control.ModifierKeys & Keys.Control = Keys.Control Then
+        If Control.ModifierKeys = Keys.None Then
             MyBase.OnCellMouseDown(e)
         Else
             'do nothing 
@@ -330,7 +330,7 @@ Public Class MyOtherDataGridView
     End Sub
 
     Protected Overrides Sub OnCellMouseDown(ByVal e As DataGridViewCellMouseEventArgs)
-        If Control.ModifierKeys & Keys.Control = Keys.Control Then
+        If Control.ModifierKeys = Keys.None Then
             MyBase.OnCellMouseDown(e)
         Else
             'do nothing 
