@@ -2,7 +2,7 @@
 ''' The accel/decel, idle air control and model setup editors, opened as their menus open them and
 ''' edited through their own controls; offline, and online against the stand-in.
 ''' </summary>
-Public Class EditorsBTests
+Public Class EngineEditorsTests
 
     <Fact>
     Public Sub AccelTableEditIsKeptInTheCalibration()

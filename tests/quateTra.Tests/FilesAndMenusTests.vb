@@ -1,4 +1,4 @@
-Public Class JoinsTests
+Public Class FilesAndMenusTests
     ''' <summary>
     ''' MainForm, once its Load has run to its last line (hiding the Debug menu): a test started
     ''' while another one's start waits in a modal question would otherwise see a half-loaded form.

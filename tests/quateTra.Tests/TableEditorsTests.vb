@@ -2,7 +2,7 @@
 ''' The Setup Tables, Battery Compensation and Coil Charge Time editors, opened as their menus open
 ''' them, offline: a grid edit reaches the calibration.
 ''' </summary>
-Public Class EditorsATests
+Public Class TableEditorsTests
 
     ''' <summary>The program's default form instances; they belong to the forms' thread, so read them there.</summary>
     Private Shared ReadOnly Property Forms As Global.quateTra.My.MyProject.MyForms

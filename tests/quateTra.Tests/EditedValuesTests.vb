@@ -1,8 +1,9 @@
 ''' <summary>
-''' Undo after paste, table markers, the transport-delay grid, copying the secondary target
-''' lambda table, the coolant calibration and the display layout folder, each through its window.
+''' Values edited through their windows: undo after paste, table markers, text that is no number
+''' in the transport-delay, compensation and launch control grids, copying the secondary target
+''' lambda table, the analog-8 PWM dead band, the coolant calibration and the display layout folder.
 ''' </summary>
-Public Class SlipsTests
+Public Class EditedValuesTests
 
     Private Shared ReadOnly Property Forms As Global.quateTra.My.MyProject.MyForms
         Get

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' The Digital Inputs, CAN Bus and Data Expander editors, opened as their menus open them, offline.
 ''' </summary>
-Public Class EditorsCTests
+Public Class InputEditorsTests
 
     ''' <summary>The program's default form instances; they belong to the forms' thread, so read them there.</summary>
     Private Shared ReadOnly Property Forms As Global.quateTra.My.MyProject.MyForms
