@@ -144,34 +144,17 @@ Public Class EcuTests
         Assert.True(StandInSaid("counters reset (flag 1)") > 0)
     End Sub
 
-    <Fact>
-    Public Sub DataLoggerDownloadWritesACsv()
+    <Theory>
+    <InlineData(".csv")>
+    <InlineData(".CSV")>
+    Public Sub DataLoggerDownloadWritesACsv(extension As String)
         Dim f = MainForm()
         Online()
         Dim csv = Path.Combine(Path.GetTempPath(), "ecutests-" & Guid.NewGuid().ToString("N"))
         UiThread.Run(Sub()
-                         f.menuDataAcq.PerformClick()
-                         UiThread.Pump(700)
-                         ' Channels RPM, TPS and MAP, picked as a user does; the change erases the log.
-                         Dim t As New Timer With {.Interval = 50}
-                         AddHandler t.Tick, Sub()
-                                                Dim d = Application.OpenForms.OfType(Of frmDataAcquisitionChannel)().FirstOrDefault(Function(x) x.Visible)
-                                                If d Is Nothing Then Return
-                                                t.Dispose()
-                                                For i = 0 To d.channelList.Items.Count - 1
-                                                    d.channelList.SetItemChecked(i, i = 0 OrElse i = 4 OrElse i = 6)
-                                                Next
-                                                d.doneButton.PerformClick()
-                                            End Sub
-                         t.Start()
-                         Forms.frmDataAcquisition.ChannelButton.PerformClick()
-                         UiThread.Pump(300)
-                         Forms.frmDataAcquisition.StartButton.PerformClick()
-                         UiThread.Pump(1500)
-                         Forms.frmDataAcquisition.StartButton.PerformClick()
-                         UiThread.Pump(1200)
+                         LogAMoment(f)
                          UiThread.Messages.Clear()
-                         AnswerFileDialog(csv & ".csv")
+                         AnswerFileDialog(csv & extension)
                          AllIn(Forms.frmDataAcquisition).OfType(Of Button)().First(Function(b) b.Text = "Get File").PerformClick()
                          Assert.True(Shown("File Transfer Success!"))
                      End Sub)
@@ -262,8 +245,8 @@ Public Class EcuTests
         Assert.Equal(4500S, frmGlobal.engineData.alRevLimitRpm)
     End Sub
 
-    ''' <summary>Opens the data logger, picks RPM, TPS and MAP and logs for a moment, as
-    ''' DataLoggerDownloadWritesACsv does.</summary>
+    ''' <summary>Opens the data logger, picks RPM, TPS and MAP as a user does (the change erases the
+    ''' log) and logs for a moment.</summary>
     Private Shared Sub LogAMoment(f As frmMain)
         f.menuDataAcq.PerformClick()
         UiThread.Pump(700)
@@ -284,23 +267,6 @@ Public Class EcuTests
         UiThread.Pump(1500)
         Forms.frmDataAcquisition.StartButton.PerformClick()
         UiThread.Pump(1200)
-    End Sub
-
-    <Fact>
-    Public Sub DataLoggerDownloadTakesAnUpperCaseExtension()
-        Dim f = MainForm()
-        Online()
-        Dim csv = Path.Combine(Path.GetTempPath(), "ecutests-" & Guid.NewGuid().ToString("N"))
-        UiThread.Run(Sub()
-                         LogAMoment(f)
-                         UiThread.Messages.Clear()
-                         AnswerFileDialog(csv & ".CSV")
-                         AllIn(Forms.frmDataAcquisition).OfType(Of Button)().First(Function(b) b.Text = "Get File").PerformClick()
-                         Assert.True(Shown("File Transfer Success!"))
-                     End Sub)
-        Dim lines = File.ReadAllLines(csv & "_001.csv")
-        File.Delete(csv & "_001.csv")
-        Assert.StartsWith("Time (sec),RPM,TPS (%),MAP", lines(0))
     End Sub
 
     <Fact>
