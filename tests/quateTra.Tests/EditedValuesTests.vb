@@ -76,11 +76,7 @@ Public Class EditedValuesTests
                          f.MenuLambdaControl.PerformClick()
                          ButtonIn(Forms.frmLambda, "", "Configure").PerformClick()
                          Dim grid = AllIn(Forms.frmLambda2).OfType(Of simpleGrid)().First(Function(x) CInt(x.Tag) = 0)
-                         grid.Focus()
-                         grid.CurrentCell = grid(2, 0)
-                         Assert.True(grid.BeginEdit(True))
-                         grid.EditingControl.Text = "x"
-                         grid.EndEdit()
+                         EditCell(grid, 2, 0, "x")
                          Dim kept = engineData.lambdaTransportValue(2)
                          ' The load row likewise falls back to its own column, which passes the
                          ' increasing-axis check.
@@ -189,11 +185,7 @@ Public Class EditedValuesTests
                          f.OpenCompA(0)
                          Dim temps = AllIn(f.frmCompArray(0)).OfType(Of MyOtherDataGridView)().First(Function(g) g.RowCount = 1 AndAlso g.ColumnCount = saved.Length)
                          Dim last = saved.Length - 1
-                         temps.Focus()
-                         temps.CurrentCell = temps(last, 0)
-                         Assert.True(temps.BeginEdit(True))
-                         temps.EditingControl.Text = "x"
-                         temps.EndEdit()
+                         EditCell(temps, last, 0, "x")
                          Dim kept = engineData.comp(0).tempArray(last)
                          engineData.comp(0).tempArray = saved
                          engineData.airTempSensorType = sensor

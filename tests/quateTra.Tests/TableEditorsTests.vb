@@ -21,15 +21,6 @@ Public Class TableEditorsTests
         Return found
     End Function
 
-    ''' <summary>Types the text into the cell and leaves it, as the user does.</summary>
-    Private Shared Sub EditCell(grid As DataGridView, col As Integer, row As Integer, text As String)
-        grid.Focus()
-        grid.CurrentCell = grid(col, row)
-        Assert.True(grid.BeginEdit(True))
-        grid.EditingControl.Text = text
-        grid.EndEdit()
-    End Sub
-
     ''' <summary>Setup Tables as its menu opens it: modally, so from the message loop, and worked on
     ''' while it waits.</summary>
     Private Shared Sub OpenSetupTables(f As frmMain)

@@ -113,6 +113,15 @@ Public Module UiThread
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllIn(x)))
     End Function
 
+    ''' <summary>Types the text into the cell and leaves it, as the user does.</summary>
+    Public Sub EditCell(grid As DataGridView, col As Integer, row As Integer, text As String)
+        grid.Focus()
+        grid.CurrentCell = grid(col, row)
+        Assert.True(grid.BeginEdit(True))
+        grid.EditingControl.Text = text
+        grid.EndEdit()
+    End Sub
+
     ''' <summary>Types the text into the box and leaves it, as the user does.</summary>
     Public Sub LeaveBox(box As TextBox, text As String)
         box.Text = text
