@@ -1202,7 +1202,7 @@ Public Class frmDisplay
                 numCols = 1
             Case 17
                 numRows = 4
-                numCols = 1
+                numCols = 2
             Case 18
                 numRows = 4
                 numCols = 3
@@ -1211,7 +1211,7 @@ Public Class frmDisplay
                 numCols = 1
             Case 20
                 numRows = 5
-                numCols = 1
+                numCols = 2
             Case 21
                 numRows = 6
                 numCols = 1
