@@ -115,7 +115,7 @@ Partial Module frmGlobal
                 myFormat = realTimeData.map.format
                 myUnit = realTimeData.map.unit
             Case LC_CHANNEL_MAF
-                ecuUnitsToLc = GramsPerRevToEcuUnits(channelValue)
+                ecuUnitsToLc = EcuUnitsToGramsPerRev(channelValue)
                 myFormat = "F1"
                 myUnit = "(g/rev)"
             Case LC_CHANNEL_RPM
