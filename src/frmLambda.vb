@@ -640,7 +640,7 @@ Public Class frmLambda
         ' RPM Lambda Enable
         With myText(21)
             .myMinValue = 0
-            .myMaxValue = 36000
+            .myMaxValue = 30000
             .myFormat = "F0"
             .myValue = engineData.lambdaMinRpm
             .Text = CStr(.myValue.ToString(.myFormat))
@@ -650,7 +650,7 @@ Public Class frmLambda
         ' RPM Lambda Disable
         With myText(22)
             .myMinValue = 0
-            .myMaxValue = 36000
+            .myMaxValue = 30000
             .myFormat = "F0"
             .myValue = engineData.lambdaMaxRpm
             .Text = CStr(.myValue.ToString(.myFormat))
