@@ -793,12 +793,13 @@ Public Class frmCompMap
             Exit Sub
         End If
 
-        ' If the text cannot be converted, the stored value of the edited column is used. The rest
-        ' of the selected range then receives that value.
+        ' If the text cannot be converted, the stored value of the edited column is used, and only
+        ' that column is written, so the rest of the selected range keeps its values.
         Try
             value = CType(mapGrid.Item(e.ColumnIndex, e.RowIndex).Value, Single)
         Catch
             value = EcuUnitsToPressure(engineData.mapCompMapArray(e.ColumnIndex))
+            selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
         End Try
 
         ' selectedColMin and selectedColMax are shared by all three grids. If nothing was selected
@@ -931,6 +932,7 @@ Public Class frmCompMap
             value = CType(fuelGrid.Item(e.ColumnIndex, e.RowIndex).Value, Single)
         Catch
             value = EcuUnitsToPercent(engineData.mapCompFuelArray(e.ColumnIndex))
+            selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
         End Try
 
         For index = selectedColMin To selectedColMax
@@ -1016,6 +1018,7 @@ Public Class frmCompMap
             value = CType(ignitionGrid.Item(e.ColumnIndex, e.RowIndex).Value, Single)
         Catch
             value = EcuUnitsToAngle(engineData.mapCompIgnitionArray(e.ColumnIndex))
+            selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
         End Try
 
         For index = selectedColMin To selectedColMax
