@@ -948,11 +948,12 @@ Public Class frmGrid
                 Case FUEL_ARRAY_INDEX
                     Try
                         ' If the text does not convert to Single, the cell's stored calibrated
-                        ' value is used, so an unreadable entry puts back the old value instead of
-                        ' raising an error.
+                        ' value is used and only that cell is written, so an unreadable entry puts
+                        ' back the old value instead of raising an error.
                         value = Grid.Item(e.ColumnIndex, e.RowIndex).Value
                     Catch
                         value = frmGlobal.arrayData.fuel.cal(e.ColumnIndex, e.RowIndex)
+                        selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                     End Try
                     For row = selectedRowMin To selectedRowMax
                         For col = selectedColMin To selectedColMax
@@ -967,6 +968,7 @@ Public Class frmGrid
                         value = Grid.Item(e.ColumnIndex, e.RowIndex).Value
                     Catch
                         value = frmGlobal.arrayData.ignition.cal(e.ColumnIndex, e.RowIndex)
+                        selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                     End Try
                     For row = selectedRowMin To selectedRowMax
                         For col = selectedColMin To selectedColMax
@@ -981,6 +983,7 @@ Public Class frmGrid
                         value = Grid.Item(e.ColumnIndex, e.RowIndex).Value
                     Catch
                         value = frmGlobal.arrayData.desiredLambda.cal(e.ColumnIndex, e.RowIndex)
+                        selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
 
                     End Try
                     For row = selectedRowMin To selectedRowMax
@@ -1018,13 +1021,20 @@ Public Class frmGrid
         Dim x As Integer
         Dim y As Integer
         Dim i As Integer
-        ' A pending red-block request overrides the selection. It uses the shared lookup indices,
-        ' not the fuel-specific ones, and the flag is consumed here.
+        ' A pending red-block request overrides the selection. It uses the lookup indices that
+        ' this table draws its red block from, and the flag is consumed here.
         If (frmGlobal.smartAddFlag) Then
-            selectedRowMin = frmGlobal.realTimeData.lookupLoad1
-            selectedRowMax = frmGlobal.realTimeData.lookupLoad2
-            selectedColMin = frmGlobal.realTimeData.lookupRpm1
-            selectedColMax = frmGlobal.realTimeData.lookupRpm2
+            If (arrayIndex = FUEL_ARRAY_INDEX) Then
+                selectedRowMin = frmGlobal.realTimeData.lookupLoad1Fuel
+                selectedRowMax = frmGlobal.realTimeData.lookupLoad2Fuel
+                selectedColMin = frmGlobal.realTimeData.lookupRpm1Fuel
+                selectedColMax = frmGlobal.realTimeData.lookupRpm2Fuel
+            Else
+                selectedRowMin = frmGlobal.realTimeData.lookupLoad1
+                selectedRowMax = frmGlobal.realTimeData.lookupLoad2
+                selectedColMin = frmGlobal.realTimeData.lookupRpm1
+                selectedColMax = frmGlobal.realTimeData.lookupRpm2
+            End If
             frmGlobal.smartAddFlag = False
             Return True
         End If
