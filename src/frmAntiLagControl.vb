@@ -1008,6 +1008,8 @@ Public Class frmAntiLagControl
   ''' </summary>
   Sub Smooth()
     Dim tmpFlag As Boolean = True
+    ' gridWithFocus starts at GRID_NONE (255), so Smooth does nothing until a grid has had focus.
+    If gridWithFocus > UBound(myGrid) Then Exit Sub 'no grid selected
 
     FindMaxMinSelectedRegion(myGrid(gridWithFocus))
 
