@@ -39,6 +39,21 @@ Public Class AntiLagTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub InterpolateBeforeAnyGridHasHadFocusChangesNothing()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim saved = CType(frmGlobal.engineData.alFuelCompArray.Clone(), Short())
+                         ' A new window, as the program has at its first opening, before a click in a grid.
+                         Using form As New frmAntiLagControl()
+                             form.MdiParent = f
+                             form.SetupWindow()
+                             form.menuSmooth.PerformClick()
+                         End Using
+                         Assert.Equal(saved, frmGlobal.engineData.alFuelCompArray)
+                     End Sub)
+    End Sub
+
     ''' <summary>Opens the window from its menu, shown as -s shows it, and ticks Enable, types 110
     ''' into fuel cell 3 and 180 into the dead band.</summary>
     Private Shared Sub EditAntiLag(f As frmMain)

@@ -155,4 +155,23 @@ Public Class DisplaysTests
                          Forms.frmOutputDiagnostics.Close()
                      End Sub)
     End Sub
+
+    <Theory>
+    <InlineData(17, 4)>
+    <InlineData(20, 5)>
+    Public Sub DisplaySizeTwoPairsWideGivesTwoPairsARow(size As Integer, rows As Integer)
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         f.menuDisplay0.PerformClick()
+                         Dim d = f.frmDisplayArray(0)
+                         Dim sizes = d.ContextMenuStrip1.Items.OfType(Of ToolStripComboBox)().First()
+                         Dim saved = sizes.SelectedIndex
+                         sizes.SelectedIndex = size
+                         Dim grid = AllIn(d).OfType(Of displayGrid)().First()
+                         Dim shown = {grid.RowCount, grid.ColumnCount}
+                         sizes.SelectedIndex = saved
+                         d.Close()
+                         Assert.Equal({rows, 4}, shown)
+                     End Sub)
+    End Sub
 End Class

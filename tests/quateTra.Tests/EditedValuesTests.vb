@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Values edited through their windows: undo after paste, table markers, text that is no number
-''' in the transport-delay, compensation and launch control grids, copying the secondary target
-''' lambda table, the analog-8 PWM dead band, the coolant calibration and the display layout folder.
+''' in the transport-delay, compensation, launch control, MAP compensation and fuel grids, the red
+''' block add, copying the secondary target lambda table, the analog-8 PWM dead band, the lambda rpm
+''' limits, the launch control arm value, the coolant calibration and the display layout folder.
 ''' </summary>
 Public Class EditedValuesTests
 
@@ -241,6 +242,105 @@ Public Class EditedValuesTests
                          engineData.lcRevLimitRpmArray = saved
                          Forms.frmLaunchControl.Close()
                          Assert.Equal(6000S, kept)
+                     End Sub)
+    End Sub
+    <Fact>
+    Public Sub MapCompensationTextThatIsNoNumberLeavesTheSelectedCells()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim saved = CType(engineData.mapCompFuelArray.Clone(), Short())
+                         engineData.mapCompFuelArray(2) = 1100
+                         engineData.mapCompFuelArray(3) = 1200
+                         f.openCompMap()
+                         ' The first grid is the fuel percent table.
+                         Dim grid = AllIn(Forms.frmCompMap).OfType(Of MyOtherDataGridView)().First()
+                         grid.Focus()
+                         grid.CurrentCell = grid(2, 0)
+                         grid(3, 0).Selected = True
+                         Assert.True(grid.BeginEdit(True))
+                         grid.EditingControl.Text = "x"
+                         grid.EndEdit()
+                         Dim kept = engineData.mapCompFuelArray(3)
+                         engineData.mapCompFuelArray = saved
+                         Forms.frmCompMap.Close()
+                         Assert.Equal(1200S, kept)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FuelTableTextThatIsNoNumberLeavesTheSelectedCells()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim raw = CType(arrayData.fuel.raw.Clone(), UShort(,)), cal = CType(arrayData.fuel.cal.Clone(), Single(,))
+                         Dim grid = f.frmFuelGrid.Grid
+                         EditCell(grid, 2, 3, "3")
+                         EditCell(grid, 3, 3, "5")
+                         Dim before = arrayData.fuel.cal(3, 3)
+                         grid.CurrentCell = grid(2, 3)
+                         grid(3, 3).Selected = True
+                         Assert.True(grid.BeginEdit(True))
+                         grid.EditingControl.Text = "x"
+                         grid.EndEdit()
+                         Dim kept = arrayData.fuel.cal(3, 3)
+                         arrayData.fuel.raw = raw
+                         arrayData.fuel.cal = cal
+                         Assert.Equal(before, kept)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RedBlockAddOnTheFuelTableAddsToTheFuelRedBlock()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim raw = CType(arrayData.fuel.raw.Clone(), UShort(,)), cal = CType(arrayData.fuel.cal.Clone(), Single(,))
+                         Dim g = f.frmFuelGrid
+                         ' As the fuel grid's Activated does.
+                         windowWithFocus = FUEL_GRID
+                         ' The fuel table's red block is at load 5, rpm 6; the other tables' at load 10, rpm 12.
+                         realTimeData.lookupLoad1Fuel = 5 : realTimeData.lookupLoad2Fuel = 5
+                         realTimeData.lookupRpm1Fuel = 6 : realTimeData.lookupRpm2Fuel = 6
+                         realTimeData.lookupLoad1 = 10 : realTimeData.lookupLoad2 = 10
+                         realTimeData.lookupRpm1 = 12 : realTimeData.lookupRpm2 = 12
+                         Dim fuelBlock = arrayData.fuel.cal(6, 5), otherBlock = arrayData.fuel.cal(12, 10)
+                         f.ToolStripAddSubText.Text = "0.5"
+                         g.MenuItemSmartAdd.PerformClick()
+                         Dim changed = {arrayData.fuel.cal(6, 5) > fuelBlock, arrayData.fuel.cal(12, 10) = otherBlock}
+                         arrayData.fuel.raw = raw
+                         arrayData.fuel.cal = cal
+                         Assert.Equal({True, True}, changed)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LambdaRpmAboveTheLimitIsKeptAsTheLimit()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim saved = engineData.lambdaMinRpm
+                         f.OpenLambda()
+                         LeaveBox(AllIn(Forms.frmLambda).OfType(Of MyTextBox)().First(Function(b) CInt(b.Tag) = 21), "33000")
+                         Dim kept = engineData.lambdaMinRpm
+                         engineData.lambdaMinRpm = saved
+                         Forms.frmLambda.Close()
+                         Assert.Equal(30000S, kept)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LaunchControlArmValueOnTheMafChannelShowsGramsPerRev()
+        Dim f = MainForm()
+        UiThread.Run(Sub()
+                         Dim channel = engineData.lcArmChannel, value = engineData.lcArmValue
+                         engineData.lcArmChannel = LC_CHANNEL_MAF
+                         engineData.lcArmValue = 250
+                         Dim shown = f.menuLaunchControl.Visible
+                         f.menuLaunchControl.Visible = True
+                         f.menuLaunchControl.PerformClick()
+                         f.menuLaunchControl.Visible = shown
+                         Dim texts = AllIn(Forms.frmLaunchControl).OfType(Of MyTextBox)().Select(Function(b) b.Text).ToList()
+                         engineData.lcArmChannel = channel
+                         engineData.lcArmValue = value
+                         Forms.frmLaunchControl.Close()
+                         Assert.Contains("2.5", texts)
                      End Sub)
     End Sub
 End Class
