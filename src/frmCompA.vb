@@ -866,7 +866,7 @@ Public Class frmCompA
     ''' <summary>
     ''' The typed value is applied to every cell of the bounding box found at CellBeginEdit, not
     ''' just the edited cell. The table is then sent once. Text that doesn't parse falls back to the
-    ''' stored value of the edited cell in display units.
+    ''' stored value of the edited cell in display units, which is put back in that cell only.
     ''' </summary>
     Private Sub Grid_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grid.CellEndEdit
 
@@ -885,6 +885,7 @@ Public Class frmCompA
                 Else
                     newValue = EcuUnitsToAngle(engineData.comp(myIndex).array(e.RowIndex(), e.ColumnIndex()))
                 End If
+                selectedRowMin = e.RowIndex() : selectedRowMax = e.RowIndex() : selectedColMin = e.ColumnIndex() : selectedColMax = e.ColumnIndex()
 
             End Try
 
@@ -1339,6 +1340,7 @@ Public Class frmCompA
                 newValue = CSng(tempGrid(e.ColumnIndex(), 0).Value)
             Catch
                 newValue = EcuUnitsToTemperature(engineData.comp(myIndex).tempArray(e.ColumnIndex()))
+                selectedColMin = e.ColumnIndex() : selectedColMax = e.ColumnIndex()
             End Try
 
             For c As Integer = selectedColMin To selectedColMax
