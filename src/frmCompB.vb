@@ -1128,6 +1128,7 @@ Partial Public Class frmCompB
                 dataValue = CSng(tpsGrid(0, e.RowIndex).Value)
             Catch
                 dataValue = frmGlobal.EcuUnitsToPercent(frmGlobal.engineData.pComp(myIndex).tpsArray(e.RowIndex))
+                selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex
             End Try
             For row = selectedRowMin To selectedRowMax
                 adjustCompXYArray(dataValue, row, TPS_FLAG)
@@ -1161,6 +1162,7 @@ Partial Public Class frmCompB
                 dataValue = CSng(pressureGrid(e.ColumnIndex, 0).Value)
             Catch
                 dataValue = frmGlobal.EcuUnitsToPressure(frmGlobal.engineData.pComp(myIndex).pressureArray(e.ColumnIndex))
+                selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
             End Try
             For col = selectedColMin To selectedColMax
                 adjustCompXYArray(dataValue, col, MAP_FLAG)
