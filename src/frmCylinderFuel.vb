@@ -554,6 +554,7 @@ Public Class frmCylinderFuel
             newValue = CSng(inputGrid.Item(e.ColumnIndex, 0).Value)
         Catch
             newValue = CSng(decodeEcuDataType(engineData.cylinderCompFuelInputArray(e.ColumnIndex)))
+            selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
         End Try
         ' The typed value is applied to every column in the selected range in turn. Each cell is
         ' checked against its neighbours as they stand after the previous cell in the range was
@@ -673,11 +674,12 @@ Public Class frmCylinderFuel
         'Coming out of edit must always be from # to # format in the correct format
         Dim newValue As Single
         ' Unconvertible text falls back to the stored percentage for the edited cell. That value
-        ' is then applied across the selected range.
+        ' is then put back in the edited cell only.
         Try
             newValue = CSng(compGrid(CInt(index)).Item(e.ColumnIndex, 0).Value)
         Catch
             newValue = CSng(decodeEcuDataComp(engineData.cylinderCompFuelValueArray(e.ColumnIndex, CInt(index))))
+            selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
         End Try
 
         ' The range comes from the last FindMaxMinSelectedRegionValue call made when editing
