@@ -625,6 +625,7 @@ Public Class frmCylinderIgnition
             value = inputGrid.Item(e.ColumnIndex, 0).Value
         Catch
             value = decodeEcuDataType(frmGlobal.engineData.cylinderCompIgnitionInputArray(e.ColumnIndex))
+            selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
         End Try
 
         ' Copy edited cell data to those not edited
@@ -753,6 +754,7 @@ Public Class frmCylinderIgnition
             value = compGrid(CInt(index_String)).Item(e.ColumnIndex, 0).Value
         Catch
             value = decodeEcuDataComp(frmGlobal.engineData.cylinderCompIgnitionValueArray(e.ColumnIndex, CInt(index_String)))
+            selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
         End Try
 
 
