@@ -293,8 +293,8 @@ Public Class frmFuelAngle
 
     ''' <summary>
     ''' Text that does not convert to Single falls back to the stored angle of the edited cell. That
-    ''' angle is then written to every selected column. The whole array is sent once, after all
-    ''' columns are adjusted.
+    ''' angle is then written back to the edited column only. The whole array is sent once, after
+    ''' all columns are adjusted.
     ''' </summary>
     Private Sub myGrid_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles myGrid1.CellEndEdit
         ' Update the array if the EscKey (cell value reset) was not pressed.
@@ -314,6 +314,7 @@ Public Class frmFuelAngle
                     value = CSng(.Item(e.ColumnIndex, e.RowIndex).Value)
                 Catch
                     value = frmGlobal.EcuUnitsToAngle(frmGlobal.engineData.fuelAngleArray(e.ColumnIndex))
+                    selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                 End Try
 
                 For a = selectedColMin To selectedColMax
