@@ -228,6 +228,7 @@ Public Class frmLambda2
                             newLoad = frmGlobal.EcuUnitsToGramsPerRev(frmGlobal.engineData.lambdaTransportLoad(e.ColumnIndex))
                             newValue = CType(newLoad.ToString("F1"), Single)
                     End Select
+                    selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                 End Try
             Case GRID_TRANSPORT
                 Try
@@ -236,6 +237,7 @@ Public Class frmLambda2
                     newValue = CType(thisGrid.Item(e.ColumnIndex, e.RowIndex).Value, Single)
                 Catch
                     newValue = frmGlobal.engineData.lambdaTransportValue(e.ColumnIndex)
+                    selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                 End Try
             Case Else
                 MsgBox("endEdit: unknown")
