@@ -500,12 +500,14 @@ Public Class frmOilInjection
                         myValue = .Item(e.ColumnIndex, e.RowIndex).Value
                     Catch
                         myValue = engineData.oilInjectionRpmArray(e.ColumnIndex)
+                        selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                     End Try
                 Case 0
                     Try
                         myValue = .Item(e.ColumnIndex, e.RowIndex).Value
                     Catch
                         myValue = engineData.oilInjectionPulseArray(e.ColumnIndex)
+                        selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                     End Try
                 Case Else
                     MsgBox("unknown")
