@@ -131,6 +131,7 @@ Partial Public Class frmPwm
                     Else
                         value = EcuUnitsToClosedLoopPwmByte(engineData.pwm(myIndex).feedForwardRefArray(e.ColumnIndex), False)
                     End If
+                    selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                 End Try
                 For row As Int32 = selectedRowMin To selectedRowMax
                     For col As Int32 = selectedColMin To selectedColMax
