@@ -472,6 +472,7 @@ Partial Public Class frmPwm
             Catch
                 ' If the cell text cannot be converted, the stored axis entry is used instead.
                 value = CSng(decodeEcuData(engineData.pwm(myIndex).xArray(e.RowIndex), engineData.pwm(myIndex).xType))
+                selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex
             End Try
 
             dataType = engineData.pwm(myIndex).xType
@@ -506,6 +507,7 @@ Partial Public Class frmPwm
                 value = CType(yGrid.Item(e.ColumnIndex, 0).Value, Single)
             Catch
                 value = CSng(decodeEcuData(engineData.pwm(myIndex).yArray(e.ColumnIndex), engineData.pwm(myIndex).yType))
+                selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
             End Try
 
             dataType = engineData.pwm(myIndex).yType
