@@ -270,6 +270,7 @@ Public Class frmSensor2
                     Else
                         editValue = frmGlobal.EcuUnitsToVolts(frmGlobal.engineData.mafSensorVoltageCal(e.ColumnIndex))
                     End If
+                    selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                 End Try
 
             Case GRID_MAF
@@ -277,6 +278,7 @@ Public Class frmSensor2
                     editValue = tmpGrid.Item(e.ColumnIndex, e.RowIndex).Value
                 Catch
                     editValue = frmGlobal.EcuUnitsToGramsPerSec(frmGlobal.engineData.mafSensorGramsPerSecCal(e.ColumnIndex))
+                    selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                 End Try
 
             Case Else
