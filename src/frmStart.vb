@@ -934,18 +934,21 @@ Public Class frmStart
                         newFloat = CSng(.Item(e.ColumnIndex, e.RowIndex).Value)
                     Catch
                         newFloat = frmGlobal.EcuUnitsToTime(CType(frmGlobal.engineData.startingFuelDelayArray(e.ColumnIndex), UInt16))
+                        selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                     End Try
                 Case GRID_DECAY
                     Try
                         newFloat = CSng(.Item(e.ColumnIndex, e.RowIndex).Value)
                     Catch
                         newFloat = frmGlobal.EcuUnitsToTime(CType(frmGlobal.engineData.startingFuelDecayArray(e.ColumnIndex), UInt16))
+                        selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                     End Try
                 Case GRID_AFTER
                     Try
                         newFloat = CSng(CType(.Item(CInt(e.ColumnIndex), e.RowIndex).Value, Single))
                     Catch
                         newFloat = frmGlobal.EcuUnitsToPercent(frmGlobal.engineData.startingFuelAfterArray(e.ColumnIndex))
+                        selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                     End Try
                 Case GRID_BEFORE
                     Try
@@ -974,6 +977,7 @@ Public Class frmStart
                         newFloat = CSng(.Item(e.ColumnIndex, e.RowIndex).Value)
                     Catch
                         newFloat = frmGlobal.EcuUnitsToTime(frmGlobal.engineData.startingFuelPrimingPulseArray(e.ColumnIndex))
+                        selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                     End Try
                 Case Else
                     MsgBox("unknown")
