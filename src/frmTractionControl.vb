@@ -1584,11 +1584,12 @@ Public Class frmTractionControl
             'Must do as a single entry in case of a change on the main grid
             'To be consistant we'll do the x and y grids the same
             Try
-                ' Text that does not convert falls back to the edited cell's stored value, and the
-                ' region is filled with that instead.
+                ' Text that does not convert falls back to the edited cell's stored value, which is
+                ' put back in that cell only.
                 mySingle = CSng(Me.grid.Item(e.ColumnIndex, e.RowIndex).Value)
             Catch
                 mySingle = ecuUnitsToTc(frmGlobal.engineData.tcDesiredArray.array(e.ColumnIndex, e.RowIndex))
+                Me.selectedRowMin = e.RowIndex : Me.selectedRowMax = e.RowIndex : Me.selectedColMin = e.ColumnIndex : Me.selectedColMax = e.ColumnIndex
             End Try
 
             For j = Me.selectedRowMin To Me.selectedRowMax
@@ -2282,6 +2283,7 @@ Public Class frmTractionControl
                 mySingle = CSng(Me.xGrid.Item(0, e.RowIndex).Value)
             Catch
                 mySingle = CSng(decodeEcuData(frmGlobal.engineData.tcDesiredArray.xArray(e.RowIndex), frmGlobal.engineData.tcDesiredArray.xType))
+                Me.selectedRowMin = e.RowIndex : Me.selectedRowMax = e.RowIndex
             End Try
 
             For i = Me.selectedRowMin To Me.selectedRowMax
@@ -2327,6 +2329,7 @@ Public Class frmTractionControl
                 mySingle = CSng(Me.yGrid.Item(e.ColumnIndex, 0).Value)
             Catch
                 mySingle = CSng(decodeEcuData(frmGlobal.engineData.tcDesiredArray.yArray(e.ColumnIndex), frmGlobal.engineData.tcDesiredArray.yType))
+                Me.selectedColMin = e.ColumnIndex : Me.selectedColMax = e.ColumnIndex
             End Try
 
             For i = Me.selectedColMin To Me.selectedColMax
