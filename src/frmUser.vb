@@ -715,6 +715,7 @@ Public Class frmUser
                 value = typeGrid.Item(e.ColumnIndex, 0).Value
             Catch
                 value = decodeEcuDataType(engineData.user(myIndex).typeArray(e.ColumnIndex))
+                selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
             End Try
 
             ' The same value goes to each column in the selected span, and each column is clamped
@@ -853,6 +854,7 @@ Public Class frmUser
                 value = channelGrid.Item(e.ColumnIndex, 0).Value
             Catch
                 value = decodeEcuDataChannel(engineData.user(myIndex).channelArray(e.ColumnIndex))
+                selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
             End Try
 
             ' Each column goes through the ordering test, so a point that would break the
