@@ -1306,6 +1306,7 @@ Public Class frmCompA
                     Case LOAD_TYPE_MAF
                         newValue = EcuUnitsToGramsPerRev(engineData.comp(myIndex).loadArray(e.RowIndex))
                 End Select
+                selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex
             End Try
 
             For r As Integer = selectedRowMin To selectedRowMax

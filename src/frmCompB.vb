@@ -746,6 +746,7 @@ Partial Public Class frmCompB
                 Else
                     dValue = frmGlobal.EcuUnitsToAngle(frmGlobal.engineData.pComp(myIndex).array(e.RowIndex, e.ColumnIndex))
                 End If
+                selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
             End Try
             For row = selectedRowMin To selectedRowMax
                 For col = selectedColMin To selectedColMax

@@ -156,6 +156,7 @@ Partial Public Class frmPwm
                 ' Input that cannot be converted falls back to the stored value in display units,
                 ' so the cell keeps its previous value.
                 value = EcuUnitsToClosedLoopPwmByte(engineData.pwm(myIndex).array(e.ColumnIndex, e.RowIndex), False)
+                selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
             End Try
 
             ' Change all values in between to match this value. routine adjustPwmArray will also change

@@ -957,12 +957,14 @@ Public Class frmStart
                         ' The before-start table is two rows by eight columns, so both indices
                         ' address the stored array.
                         newFloat = frmGlobal.EcuUnitsToPercent(frmGlobal.engineData.startingFuelBeforeArray(e.ColumnIndex, e.RowIndex))
+                        selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                     End Try
                 Case GRID_TEMP
                     Try
                         newFloat = CSng(.Item(e.ColumnIndex, e.RowIndex).Value)
                     Catch e1 As Exception
                         newFloat = frmGlobal.EcuUnitsToTemperature(frmGlobal.engineData.startingFuelTempArray(e.ColumnIndex))
+                        selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                     End Try
                 Case GRID_TIME
                     Try
@@ -971,6 +973,7 @@ Public Class frmStart
                         ' The cranking time grid is one column by two rows, so its stored array is
                         ' indexed by row, not column.
                         newFloat = frmGlobal.EcuUnitsToTime(frmGlobal.engineData.startingFuelTimeArray(e.RowIndex))
+                        selectedRowMin = e.RowIndex : selectedRowMax = e.RowIndex : selectedColMin = e.ColumnIndex : selectedColMax = e.ColumnIndex
                     End Try
                 Case GRID_PRIME
                     Try
