@@ -219,6 +219,14 @@ Public Class EditedValuesTests
                      End Sub)
     End Sub
 
+    ''' <summary>Opens Launch Control from its menu, shown for the click as the menu is when enabled.</summary>
+    Private Shared Sub OpenLaunchControl(f As frmMain)
+        Dim shown = f.menuLaunchControl.Visible
+        f.menuLaunchControl.Visible = True
+        f.menuLaunchControl.PerformClick()
+        f.menuLaunchControl.Visible = shown
+    End Sub
+
     <Fact>
     Public Sub LaunchControlTextThatIsNoNumberLeavesTheSelectedCells()
         Dim f = MainForm()
@@ -226,18 +234,10 @@ Public Class EditedValuesTests
                          Dim saved = CType(engineData.lcRevLimitRpmArray.Clone(), Short())
                          engineData.lcRevLimitRpmArray(2) = 5000
                          engineData.lcRevLimitRpmArray(3) = 6000
-                         Dim shown = f.menuLaunchControl.Visible
-                         f.menuLaunchControl.Visible = True
-                         f.menuLaunchControl.PerformClick()
-                         f.menuLaunchControl.Visible = shown
+                         OpenLaunchControl(f)
                          ' Grid 0 is the rev limit table.
                          Dim grid = AllIn(Forms.frmLaunchControl).OfType(Of simpleGrid)().First(Function(g) g.Tag IsNot Nothing AndAlso CInt(g.Tag) = 0)
-                         grid.Focus()
-                         grid.CurrentCell = grid(2, 0)
-                         grid(3, 0).Selected = True
-                         Assert.True(grid.BeginEdit(True))
-                         grid.EditingControl.Text = "x"
-                         grid.EndEdit()
+                         EditCell(grid, 2, 0, "x", grid(3, 0))
                          Dim kept = engineData.lcRevLimitRpmArray(3)
                          engineData.lcRevLimitRpmArray = saved
                          Forms.frmLaunchControl.Close()
@@ -254,12 +254,7 @@ Public Class EditedValuesTests
                          f.openCompMap()
                          ' The first grid is the fuel percent table.
                          Dim grid = AllIn(Forms.frmCompMap).OfType(Of MyOtherDataGridView)().First()
-                         grid.Focus()
-                         grid.CurrentCell = grid(2, 0)
-                         grid(3, 0).Selected = True
-                         Assert.True(grid.BeginEdit(True))
-                         grid.EditingControl.Text = "x"
-                         grid.EndEdit()
+                         EditCell(grid, 2, 0, "x", grid(3, 0))
                          Dim kept = engineData.mapCompFuelArray(3)
                          engineData.mapCompFuelArray = saved
                          Forms.frmCompMap.Close()
@@ -276,11 +271,7 @@ Public Class EditedValuesTests
                          EditCell(grid, 2, 3, "3")
                          EditCell(grid, 3, 3, "5")
                          Dim before = arrayData.fuel.cal(3, 3)
-                         grid.CurrentCell = grid(2, 3)
-                         grid(3, 3).Selected = True
-                         Assert.True(grid.BeginEdit(True))
-                         grid.EditingControl.Text = "x"
-                         grid.EndEdit()
+                         EditCell(grid, 2, 3, "x", grid(3, 3))
                          Dim kept = arrayData.fuel.cal(3, 3)
                          arrayData.fuel.raw = raw
                          arrayData.fuel.cal = cal
@@ -332,10 +323,7 @@ Public Class EditedValuesTests
                          Dim channel = engineData.lcArmChannel, value = engineData.lcArmValue
                          engineData.lcArmChannel = LC_CHANNEL_MAF
                          engineData.lcArmValue = 250
-                         Dim shown = f.menuLaunchControl.Visible
-                         f.menuLaunchControl.Visible = True
-                         f.menuLaunchControl.PerformClick()
-                         f.menuLaunchControl.Visible = shown
+                         OpenLaunchControl(f)
                          Dim texts = AllIn(Forms.frmLaunchControl).OfType(Of MyTextBox)().Select(Function(b) b.Text).ToList()
                          engineData.lcArmChannel = channel
                          engineData.lcArmValue = value

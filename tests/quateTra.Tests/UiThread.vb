@@ -113,10 +113,12 @@ Public Module UiThread
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllIn(x)))
     End Function
 
-    ''' <summary>Types the text into the cell and leaves it, as the user does.</summary>
-    Public Sub EditCell(grid As DataGridView, col As Integer, row As Integer, text As String)
+    ''' <summary>Types the text into the cell and leaves it, as the user does; with alsoSelected, that
+    ''' cell is selected too, as a shift-click selects it, before the edit begins.</summary>
+    Public Sub EditCell(grid As DataGridView, col As Integer, row As Integer, text As String, Optional alsoSelected As DataGridViewCell = Nothing)
         grid.Focus()
         grid.CurrentCell = grid(col, row)
+        If alsoSelected IsNot Nothing Then alsoSelected.Selected = True
         Assert.True(grid.BeginEdit(True))
         grid.EditingControl.Text = text
         grid.EndEdit()
